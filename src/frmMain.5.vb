@@ -1,0 +1,499 @@
+Imports System.IO
+Imports BasEdit.modDisk
+Imports BasEdit.modUtility
+
+Partial Public Class frmMain
+    Inherits System.Windows.Forms.Form
+
+#Region "Fields"
+
+#End Region
+
+#Region "various Subs & Functions"
+    Private Sub AttachDiskimageToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles AttachDiskimageToolStripMenuItem.Click
+
+        Dim aktFile As String
+        ' The loop repeats only while aktFile is empty, which happens when an image opened but the
+        ' pick in frmDisk was cancelled, so the file dialog is shown again. A cancelled file
+        ' dialog or an image that fails to open ends the loop.
+        Do
+            ' Detach any image first. If this attach is cancelled, no image stays attached and
+            ' every disk menu item stays disabled.
+            If DiskOpen Then
+                DiskOpen = False
+                DetachDiskimageToolStripMenuItem.Enabled = False
+                DirectoryToolStripMenuItem.Enabled = False
+                LoadFromDiskToolStripMenuItem.Enabled = False
+                SaveToDiskToolStripMenuItem.Enabled = False
+                LoadPETSCIIFromDiskToolStripMenuItem.Enabled = False
+                SavePETSCIIToDiskToolStripMenuItem.Enabled = False
+                DiskSelFile = ""
+            End If
+
+            Try
+                OpenFileDialog1.InitialDirectory = WorkDir
+                OpenFileDialog1.Filter = "Dxx files (*d*)|*.d*"
+                OpenFileDialog1.FilterIndex = 1
+                ' Reset so a cancelled dialog gives "" here instead of the previous selection. The
+                ' result of ShowDialog is never checked, so this reset is how cancel is detected.
+                OpenFileDialog1.FileName = ""
+                OpenFileDialog1.ShowDialog()
+            Catch ex As Exception
+                MsgBox(ex.Message, MsgBoxStyle.Information)
+            End Try
+
+            aktFile = OpenFileDialog1.FileName
+            If File.Exists(aktFile) Then
+                WorkDir = Path.GetDirectoryName(aktFile)
+                If OpenDisk(aktFile) Then    ' open
+                    ' Non-empty marker set before frmDisk opens. Afterwards an empty DiskSelFile
+                    ' means cancel, so if the dialog leaves the value unchanged, the image counts
+                    ' as attached.
+                    DiskSelFile = "xx"
+                    frmDisk.lblInfo.Text = "Return to attach or ESC to cancel"
+                    frmDisk.DirOnly = True
+                    frmDisk.ShowDialog()
+                    If DiskSelFile = "" Then
+                        aktFile = ""
+                    Else
+                        DetachDiskimageToolStripMenuItem.Enabled = True
+                        DirectoryToolStripMenuItem.Enabled = True
+                        LoadFromDiskToolStripMenuItem.Enabled = True
+                        SaveToDiskToolStripMenuItem.Enabled = True
+                        LoadPETSCIIFromDiskToolStripMenuItem.Enabled = True
+                        SavePETSCIIToDiskToolStripMenuItem.Enabled = True
+                        ' Clear the marker again, because the Load and Save handlers treat any
+                        ' non-empty DiskSelFile after their dialog as a chosen file.
+                        DiskSelFile = ""
+                        DiskOpen = True
+                    End If
+                End If
+            Else
+                ' Any non-empty value ends the loop. This branch runs when the dialog was
+                ' cancelled, since FileName was reset to "" before it opened.
+                aktFile = "xxx"
+            End If
+        Loop While aktFile = ""
+
+    End Sub
+    ''' <summary>
+    ''' Only clears DiskOpen and disables the menu items that need an image. DiskSelFile is left as
+    ''' it is.
+    ''' </summary>
+    Private Sub DetachDiskimageToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles DetachDiskimageToolStripMenuItem.Click
+
+        If DiskOpen Then
+            DiskOpen = False
+            DetachDiskimageToolStripMenuItem.Enabled = False
+            DirectoryToolStripMenuItem.Enabled = False
+            LoadFromDiskToolStripMenuItem.Enabled = False
+            SaveToDiskToolStripMenuItem.Enabled = False
+            LoadPETSCIIFromDiskToolStripMenuItem.Enabled = False
+            SavePETSCIIToDiskToolStripMenuItem.Enabled = False
+        End If
+
+    End Sub
+    Private Sub DirectoryToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles DirectoryToolStripMenuItem.Click
+
+        ' The disk manager starts in the process's current directory, not in WorkDir.
+        frmDiskManager.AktDir = My.Computer.FileSystem.CurrentDirectory
+        frmDiskManager.ShowDialog()
+
+    End Sub
+
+    Private Sub LoadFromDiskToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles LoadFromDiskToolStripMenuItem.Click
+
+        frmDisk.lblInfo.Text = "Return to use file, ESC to cancel"
+        frmDisk.DirOnly = False
+        frmDisk.ShowDialog()
+        ' An empty DiskSelFile after frmDisk means the load was cancelled. LastLoadFromImage is
+        ' set only when a file was actually loaded.
+        If DiskSelFile <> "" Then
+            LoadAnyDiskFile(DiskSelFile, False, False)
+            LastLoadFromImage = True
+        End If
+
+    End Sub
+    Private Sub LoadPETSCIIFromDiskToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles LoadPETSCIIFromDiskToolStripMenuItem.Click
+
+        frmDisk.lblInfo.Text = "Return to use file, ESC to cancel"
+        frmDisk.DirOnly = False
+        frmDisk.ShowDialog()
+        If DiskSelFile <> "" Then
+            LoadAnyDiskFile(DiskSelFile, False, False)
+            LastLoadFromImage = True
+        End If
+
+    End Sub
+    Private Sub ChangeFontToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ChangeFontToolStripMenuItem.Click
+
+        Dim aktFile As String
+        Dim Temp As String
+
+        Try
+            OpenFileDialog1.InitialDirectory = Path.GetDirectoryName(modUtility.myConfig.Chargen)
+            OpenFileDialog1.Filter = "Font files (*.*)|*.*"
+            OpenFileDialog1.FilterIndex = 1
+            OpenFileDialog1.FileName = ""
+            OpenFileDialog1.ShowDialog()
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information)
+        End Try
+
+        aktFile = OpenFileDialog1.FileName
+        If File.Exists(aktFile) Then
+            ' An empty Chargen after MakeFonts is taken as failure. The old path is then put back
+            ' and the fonts are built again from it, so a bad font file leaves the previous font
+            ' in use.
+            Temp = modUtility.myConfig.Chargen          ' keep a copy
+            modUtility.myConfig.Chargen = aktFile
+
+            ' Timer1 is stopped while the fonts are rebuilt and started again afterwards.
+            Timer1.Enabled = False
+            modUtility.MakeFonts()
+            If modUtility.myConfig.Chargen = "" Then
+                modUtility.myConfig.Chargen = Temp
+                modUtility.MakeFonts()
+            End If
+            modUtility.EditInfo.ShowAll = True
+            Timer1.Enabled = True
+        End If
+
+    End Sub
+    Private Sub ChangeASCIITokenizerToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles ChangeASCIITokenizerToolStripMenuItem.Click
+
+        Dim aktFile As String
+
+        Try
+            OpenFileDialog1.InitialDirectory = Path.GetDirectoryName(modUtility.myConfig.PetCat)
+            OpenFileDialog1.Filter = "ASCII tokenizer files (*.txt)|*.txt"
+            OpenFileDialog1.FilterIndex = 1
+            OpenFileDialog1.FileName = ""
+            OpenFileDialog1.ShowDialog()
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information)
+        End Try
+
+        aktFile = OpenFileDialog1.FileName
+        If File.Exists(aktFile) Then
+            LoadPetCat(aktFile)     ' load the ASCII tokenizer file
+            ' The menu caption shows the name of the tokenizer now loaded.
+            ChangeASCIITokenizerToolStripMenuItem.Text = "Change ASCII tokenizer (" + PetCatName + ")"
+        End If
+
+    End Sub
+    Private Sub LoadASCIIToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles LoadASCIIToolStripMenuItem.Click
+
+        Dim aktFile As String
+
+        Try
+            OpenFileDialog1.InitialDirectory = WorkDir
+            OpenFileDialog1.Filter = "CBM-ASCII files (*.txt)|*.txt|all files (*.*)|*.*"
+            OpenFileDialog1.FilterIndex = 1
+            OpenFileDialog1.FileName = ""
+            OpenFileDialog1.ShowDialog()
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information)
+        End Try
+
+        aktFile = OpenFileDialog1.FileName
+        ' Only an empty name is rejected here. The file is not checked for existence before
+        ' loading.
+        If aktFile <> "" Then
+
+            WorkDir = Path.GetDirectoryName(aktFile)
+            LoadAnyFile(aktFile, True, True)
+
+            LastLoadFromImage = False
+
+        End If
+
+    End Sub
+
+    Private Sub SaveASCIIToolStripMenuItem1_Click(sender As Object, e As System.EventArgs) Handles SaveASCIIToolStripMenuItem1.Click
+
+        Dim aktFile As String = ""
+
+        Try
+            SaveFileDialog1.InitialDirectory = WorkDir
+            SaveFileDialog1.Filter = "ASCII files|*.txt|all files|*.*"
+            SaveFileDialog1.FilterIndex = 1
+            ' Default name is the current file's base name with .txt, e.g. FName "game.prg" gives
+            ' "game.txt". An empty FName gives ".txt".
+            SaveFileDialog1.FileName = Path.GetFileNameWithoutExtension(modUtility.FileInfo.FName) + ".txt"
+            SaveFileDialog1.ShowDialog()
+            aktFile = SaveFileDialog1.FileName
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information)
+            ' An exception from the dialog leaves aktFile empty, so nothing is saved.
+            aktFile = ""
+        End Try
+
+        If aktFile <> "" Then
+
+            WorkDir = Path.GetDirectoryName(aktFile)
+            modUtility.SaveASCIIFile(aktFile)
+
+        End If
+
+        EditInfo.ShowAll = True
+
+        LastLoadFromImage = False
+
+    End Sub
+
+    Private Sub ChangeBasicDialectTokensToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles ChangeBasicDialectTokensToolStripMenuItem.Click
+
+        Dim aktfile As String
+
+        Try
+            OpenFileDialog1.InitialDirectory = Path.GetDirectoryName(modUtility.myConfig.TokenFile)
+            OpenFileDialog1.Filter = "Basic token files|*.txt"
+            OpenFileDialog1.FilterIndex = 1
+            OpenFileDialog1.FileName = ""
+            OpenFileDialog1.ShowDialog()
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information)
+        End Try
+
+        aktfile = OpenFileDialog1.FileName
+        If File.Exists(aktfile) Then
+
+            Timer1.Enabled = False
+            ' The order matters: the old dialect's tokens are cleared before the new file is
+            ' loaded, so the two sets never mix, and they are sorted before the source is reparsed
+            ' with them.
+            modUtility.ClearTokens()
+            modUtility.LoadToken(aktfile)
+            modUtility.SortTokens()
+            ' A failed reparse is only reported. The new token set stays loaded either way.
+            If Not modUtility.EditReParse() Then
+                MsgBox("Problems while reparsing!", MsgBoxStyle.Information)
+            End If
+            ' The caption shows the name of the dialect now loaded.
+            ChangeBasicDialectTokensToolStripMenuItem.Text = "Change BASIC version (" + modUtility.BasTokenName + ")"
+            Timer1.Enabled = True
+
+            EditInfo.ShowAll = True      ' tokens could change in length -> new line
+
+        End If
+
+    End Sub
+
+    Private Sub SaveToDiskToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles SaveToDiskToolStripMenuItem.Click
+
+        ' Nothing is saved unless the program tokenizes. What goes to the image is
+        ' FileInfo.OrgFile, stored as a PRG file.
+        If TokenizeProg() Then
+            frmDisk.lblInfo.Text = "Return to save file, ESC to cancel"
+            frmDisk.DirOnly = False
+            frmDisk.ShowDialog()
+            ' An empty DiskSelFile after the dialog means ESC. Only then is the save skipped.
+            If DiskSelFile <> "" Then
+                DiskImage.SaveFile(DiskSelFile, modUtility.FileInfo.OrgFile, FileType.Prg)
+                LastLoadFromImage = True
+            End If
+        End If
+
+    End Sub
+    Private Sub CreateEmptyDiskimageToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles CreateEmptyDiskimageToolStripMenuItem.Click
+
+        Dim aktFile As String = ""
+
+        Try
+            SaveFileDialog1.Filter = "Dxx files|*.d*|all files|*.*"
+            SaveFileDialog1.FilterIndex = 1
+            SaveFileDialog1.FileName = "Empty.d64"
+            SaveFileDialog1.ShowDialog()
+            aktFile = SaveFileDialog1.FileName
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information)
+            aktFile = ""
+        End Try
+
+        If aktFile <> "" Then
+
+            ' An existing file of the same name is removed before the empty image is written to
+            ' that path.
+            If File.Exists(aktFile) Then File.Delete(aktFile)
+            modDisk.CreateEmptyDisk(aktFile)
+
+            If modDisk.OpenDisk(aktFile) Then    ' open
+                ' Same marker as in attach: an empty DiskSelFile after frmDisk means the attach
+                ' was cancelled.
+                DiskSelFile = "xx"
+                frmDisk.lblInfo.Text = "Return to attach or ESC to cancel"
+                frmDisk.DirOnly = True
+                frmDisk.ShowDialog()
+                If DiskSelFile <> "" Then
+                    DetachDiskimageToolStripMenuItem.Enabled = True
+                    DirectoryToolStripMenuItem.Enabled = True
+                    LoadFromDiskToolStripMenuItem.Enabled = True
+                    SaveToDiskToolStripMenuItem.Enabled = True
+                    LoadPETSCIIFromDiskToolStripMenuItem.Enabled = True
+                    SavePETSCIIToDiskToolStripMenuItem.Enabled = True
+                    DiskSelFile = ""
+                    DiskOpen = True
+                End If
+            End If
+
+        End If
+
+        EditInfo.ShowAll = True
+
+    End Sub
+
+    Private Sub SavePETSCIIToDiskToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles SavePETSCIIToDiskToolStripMenuItem.Click
+
+        LastLoadFromImage = True
+
+        MsgBox("Not implemented yet...", MsgBoxStyle.Information)
+
+    End Sub
+
+    Private Sub ImportBinaryAsDATAToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles ImportBinaryAsDATAToolStripMenuItem.Click
+
+        Dim aktFile As String
+
+        Try
+            OpenFileDialog1.Filter = "Binary files|*.*"
+            OpenFileDialog1.FilterIndex = 1
+            OpenFileDialog1.FileName = ""
+            OpenFileDialog1.ShowDialog()
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information)
+        End Try
+
+        aktFile = OpenFileDialog1.FileName
+        If File.Exists(aktFile) Then
+            EditInsertBinary(aktFile)
+        End If
+
+    End Sub
+
+    Private Sub NewProjectToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles NewProjectToolStripMenuItem.Click
+
+        ' Project is reset before the dialog opens, so an empty ProjectName afterwards means the
+        ' dialog was cancelled. The menus then return to the no-project state.
+        Project = New ProjectType
+        dlgProject.ShowDialog()
+
+        If Project.ProjectName <> "" Then
+
+            ClearSource(True)
+            SetLabelMode()
+            ' Old jump entries point into the previous source, so they are dropped with it.
+            BackJump.Clear()
+
+            SaveProjectToolStripMenuItem.Enabled = True
+            CloseToolStripMenuItem.Enabled = True
+            EditToolStripMenuItem1.Enabled = True
+            ProjectToolStripMenuItem.Text = "Project (" + Project.ProjectName + ")"
+            ' New and Open stay disabled while a project is open. Only Close turns them back on.
+            NewProjectToolStripMenuItem.Enabled = False
+            OpenProjectToolStripMenuItem.Enabled = False
+
+            LoadProject(Project.ProjectName)
+
+        Else
+
+            SaveProjectToolStripMenuItem.Enabled = False
+            CloseToolStripMenuItem.Enabled = False
+            EditToolStripMenuItem1.Enabled = False
+            ProjectToolStripMenuItem.Text = "Project"
+            NewProjectToolStripMenuItem.Enabled = True
+            OpenProjectToolStripMenuItem.Enabled = True
+
+        End If
+
+    End Sub
+
+    Private Sub OpenProjectToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles OpenProjectToolStripMenuItem.Click
+
+        Dim aktFile As String
+
+        Try
+            OpenFileDialog1.InitialDirectory = WorkDir
+            OpenFileDialog1.Filter = "Project files (*.cbe)|*.cbe|all files (*.*)|*.*"
+            OpenFileDialog1.FilterIndex = 1
+            OpenFileDialog1.FileName = ""
+            OpenFileDialog1.ShowDialog()
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information)
+        End Try
+
+        aktFile = OpenFileDialog1.FileName
+        If File.Exists(aktFile) Then
+
+            WorkDir = Path.GetDirectoryName(aktFile)
+            ' Clear jump history before LoadProject replaces the source.
+            BackJump.Clear()
+
+            LoadProject(aktFile)
+
+            SaveProjectToolStripMenuItem.Enabled = True
+            CloseToolStripMenuItem.Enabled = True
+            EditToolStripMenuItem1.Enabled = True
+            ProjectToolStripMenuItem.Text = "Project (" + Project.ProjectName + ")"
+            NewProjectToolStripMenuItem.Enabled = False
+            OpenProjectToolStripMenuItem.Enabled = False
+
+        End If
+
+    End Sub
+
+    Private Sub SaveProjectToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles SaveProjectToolStripMenuItem.Click
+
+        If Project.ProjectName <> "" Then
+            WorkDir = Path.GetDirectoryName(Project.ProjectName)
+            modUtility.SaveProject(Project.ProjectFile)
+        End If
+
+    End Sub
+
+    Private Sub CloseToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CloseToolStripMenuItem.Click
+
+        ' Replacing Project and clearing the source ends the project. The menus go back to the
+        ' same state as a cancelled new project.
+        Project = New ProjectType
+        SaveProjectToolStripMenuItem.Enabled = False
+        CloseToolStripMenuItem.Enabled = False
+        EditToolStripMenuItem1.Enabled = False
+        ProjectToolStripMenuItem.Text = "Project"
+        NewProjectToolStripMenuItem.Enabled = True
+        OpenProjectToolStripMenuItem.Enabled = True
+        modUtility.ClearSource(True)
+        EditInfo.ShowAll = True
+
+    End Sub
+
+    Private Sub EditToolStripMenuItem1_Click(sender As Object, e As System.EventArgs) Handles EditToolStripMenuItem1.Click
+
+        dlgProject.ShowDialog()
+        ' The dialog can change ProjectName, so the menu caption is rebuilt afterwards.
+        ProjectToolStripMenuItem.Text = "Project (" + Project.ProjectName + ")"
+
+    End Sub
+
+    Private Sub CutToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CutToolStripMenuItem.Click
+
+        ' True cuts the block, False (in Copy) keeps it in the source.
+        modUtility.EditCutOrCopyBlock(True)
+
+    End Sub
+
+    Private Sub CopyToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CopyToolStripMenuItem.Click
+
+        modUtility.EditCutOrCopyBlock(False)
+
+    End Sub
+
+    Private Sub PasteToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles PasteToolStripMenuItem.Click
+
+        modUtility.EditInsertBlock()
+
+    End Sub
+
+#End Region
+
+End Class
