@@ -3,8 +3,6 @@ Partial Public Class frmMain
 
 #Region "Imports"
 
-    Declare Auto Function GetKeyboardState Lib "user32.dll" (ByVal ParamArray KeyStates() As Byte) As Boolean
-
 #End Region
 
 #Region "Variables"

@@ -427,14 +427,7 @@ Partial Public Class frmMain
                     Case 308
                         ProofreaderF8ToolStripMenuItem_Click(Nothing, Nothing)
                     Case 309
-                        ' Without a file name, this goes through Save As; the crunch flag is taken
-                        ' from the menu item's Enabled state.
-                        If Not (FileInfo.FName = "") Then
-                            SavePrgFile(FileInfo.FName, CrunchLinesToolStripMenuItem1.Enabled)
-                            EditInfo.ShowAll = True
-                        Else
-                            SaveToolStripMenuItem_Click(Nothing, Nothing)
-                        End If
+                        SavePrg()
                     Case 269
                         EditChangeFontsize()
                     Case 521
@@ -625,6 +618,71 @@ Partial Public Class frmMain
         End If
 
         Return LineNo
+    End Function
+
+    ''' <summary>
+    ''' F9: saves to the current file. Without a file name, this goes through Save As; the crunch
+    ''' flag is taken from the menu item's Enabled state.
+    ''' </summary>
+    Private Sub SavePrg()
+        If Not (FileInfo.FName = "") Then
+            SavePrgFile(FileInfo.FName, CrunchLinesToolStripMenuItem1.Enabled)
+            EditInfo.ShowAll = True
+        Else
+            SaveToolStripMenuItem_Click(Nothing, Nothing)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Double-click or "Jump to ..." on a line number: the cursor row goes onto BackJump and the
+    ''' cursor moves to that line. Cells outside the listing or not on a number do nothing.
+    ''' </summary>
+    Private Sub JumpToLine(ByVal x As Integer, ByVal y As Integer)
+        Dim LineNo As Integer = GetJumpLineNo(x, y)
+
+        ' GetJumpLineNo gives 0 for rows outside the listing, so those are left out here.
+        If LineNo >= 0 And y >= 0 And y + EditInfo.OffY <= MaxEditLine Then
+            BackJump.Add(EditInfo.Y + EditInfo.OffY)
+            EditJumpTo(LineNo)
+            EditInfo.ShowAll = True
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Label mode: the name under the cell x, y (letters, digits and "_") is looked up as a label
+    ''' line "NAME:", and the cursor moves there. A name followed by "=" before the next ":" is an
+    ''' assignment and is not taken.
+    ''' </summary>
+    Private Sub JumpToLabel(ByVal x As Integer, ByVal y As Integer)
+        Dim Label As String = GetJumpLabel(x, y)
+
+        If Label <> "" AndAlso LabelExists(Label) Then
+            BackJump.Add(EditInfo.Y + EditInfo.OffY)
+            EditJumpToLabel(Label)
+            EditInfo.ShowAll = True
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Returns "NAME:" for the name under the cell x, y, or "" when there is none.
+    ''' </summary>
+    Private Function GetJumpLabel(ByVal x As Integer, ByVal y As Integer) As String
+        Dim c As String
+        Dim i, j As Integer
+
+        If y < 0 Or y + EditInfo.OffY > MaxEditLine Then Return ""
+        c = EditLines(y + EditInfo.OffY).Line
+        i = x + EditInfo.OffX
+        If i < 0 Or i >= c.Length Then Return ""
+        j = i
+        Do While j < c.Length AndAlso (Char.IsLetterOrDigit(c, j) Or c.Substring(j, 1) = "_")
+            j = j + 1
+        Loop
+        Do While i > 0 AndAlso (Char.IsLetterOrDigit(c, i - 1) Or c.Substring(i - 1, 1) = "_")
+            i = i - 1
+        Loop
+        If j = x + EditInfo.OffX OrElse Not Check4Label(c, i) Then Return ""
+        Return c.Substring(i, j - i) + ":"
     End Function
 
     ''' <summary>

@@ -242,6 +242,83 @@ Partial Public Class frmMain
 
     End Sub
 
+    Private Sub SaveToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles SaveToolStripMenuItem.Click
+
+        Dim aktFile As String = ""
+
+        Try
+            SaveFileDialog1.InitialDirectory = WorkDir
+            SaveFileDialog1.Filter = "PRG files|*.prg|all files|*.*"
+            SaveFileDialog1.FilterIndex = 1
+            SaveFileDialog1.FileName = Path.GetFileNameWithoutExtension(modUtility.FileInfo.FName) + ".prg"
+            If SaveFileDialog1.ShowDialog() = DialogResult.OK Then aktFile = SaveFileDialog1.FileName
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information)
+            aktFile = ""
+        End Try
+
+        If aktFile <> "" Then
+
+            WorkDir = Path.GetDirectoryName(aktFile)
+            SavePrgFile(aktFile, CrunchLinesToolStripMenuItem1.Checked)
+            LastLoadFromImage = False
+
+        End If
+
+        EditInfo.ShowAll = True
+
+    End Sub
+
+    Private Sub ProofreaderF8ToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles ProofreaderF8ToolStripMenuItem.Click
+
+        ' The dialog sets ProofEnabled and ProofFunction; the text width is then laid out again so
+        ' the checksum column does not overlap the text.
+        dlgProofReader.ShowDialog()
+        frmMain_Resize(Me, EventArgs.Empty)
+
+    End Sub
+
+    ''' <summary>
+    ''' F5: saves as F9 does and starts the emulator that BasEdit.ini names for the start address
+    ''' (EMU-n for StartAdrInfo n, else EMU) with the program. A source loaded from the attached
+    ''' image is saved back into the image and handed over as image:NAME.
+    ''' </summary>
+    Private Sub RunPrg()
+
+        Dim Emu As String = myConfig.Emu(myConfig.StartAdrInfo)
+        Dim EmuParams As String = myConfig.EmuParams(myConfig.StartAdrInfo)
+        Dim Target As String
+
+        If Emu = "" Then
+            Emu = myConfig.Emu(0)
+            EmuParams = myConfig.EmuParams(0)
+        End If
+        If Emu = "" Then
+            MsgBox("No emulator configured (EMU in BasEdit.ini)!", MsgBoxStyle.Information)
+            Exit Sub
+        End If
+
+        If LastLoadFromImage And DiskOpen And FileInfo.FName <> "" Then
+            If Not TokenizeProg() Then
+                MsgBox("Error tokenizing program!", MsgBoxStyle.Critical)
+                Exit Sub
+            End If
+            If Not DiskImage.SaveFile(FileInfo.FName, FileInfo.OrgFile, clsDirEntry.FileTypeEnum.PRG) Then Exit Sub
+            Target = ImageFile + ":" + CBMtoVICE(FileInfo.FName)
+        Else
+            SavePrg()
+            If FileInfo.FName = "" Then Exit Sub
+            Target = FileInfo.FName
+        End If
+
+        Try
+            Process.Start(Emu, (EmuParams + " """ + Target + """").Trim)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information)
+        End Try
+
+    End Sub
+
     Private Sub ChangeBasicDialectTokensToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles ChangeBasicDialectTokensToolStripMenuItem.Click
 
         Dim aktfile As String
@@ -290,7 +367,7 @@ Partial Public Class frmMain
             frmDisk.ShowDialog()
             ' An empty DiskSelFile after the dialog means ESC. Only then is the save skipped.
             If DiskSelFile <> "" Then
-                DiskImage.SaveFile(DiskSelFile, modUtility.FileInfo.OrgFile, FileType.Prg)
+                DiskImage.SaveFile(DiskSelFile, modUtility.FileInfo.OrgFile, clsDirEntry.FileTypeEnum.PRG)
                 LastLoadFromImage = True
             End If
         End If

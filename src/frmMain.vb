@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
@@ -74,14 +72,5 @@ Partial Public Class frmMain
     Private ContextX As Integer
     Private ContextY As Integer
 
-    ''' <summary>
-    ''' GetKeyboardState fills a buffer of at least 256 bytes, one per virtual-key code. The high
-    ''' bit of each byte is set while that key is down, and the low bit holds the toggle state of
-    ''' keys such as NUMLOCK. A smaller array risks a write past its end. The call returns False on
-    ''' failure. Because SetLastError is set, Marshal.GetLastWin32Error gives the reason.
-    ''' </summary>
-    <DllImport("user32.dll", EntryPoint:="GetKeyboardState", CharSet:=CharSet.Auto, SetLastError:=True)> _
-    Public Shared Function GetKeyboardState(ByVal ParamArray KeyStates As Byte()) As Boolean
-    End Function
 
 End Class
