@@ -146,10 +146,8 @@ Public Class dlgProject
         help = GetFileName(help)
 
         If System.IO.File.Exists(NormalizeSeparator(AsciiDir & "\" & help)) Then
-            ClearTokens()
             LoadPetCat(NormalizeSeparator(AsciiDir & "\" & help))
         ElseIf System.IO.File.Exists(NormalizeSeparator(WorkDir & "\" & help)) Then
-            ClearTokens()
             LoadPetCat(NormalizeSeparator(WorkDir & "\" & help))
         Else
             ' The timer is not touched here, because this handler never switches it off.

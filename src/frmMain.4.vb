@@ -538,7 +538,7 @@ Partial Public Class frmMain
         Dim y As Integer = -1
 
         x = Math.Truncate(e.Location.X / EditInfo.FontSize)
-        y = Math.Truncate(e.Location.Y / EditInfo.FontSize)
+        y = Math.Truncate((e.Location.Y - MinY) / EditInfo.FontSize)
 
         If EditInfo.IsLabel Then
             JumpToLabel(x, y)
@@ -622,11 +622,11 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' F9: saves to the current file. Without a file name, this goes through Save As; the crunch
-    ''' flag is taken from the menu item's Enabled state.
+    ''' flag is the "Crunch lines" check mark.
     ''' </summary>
     Private Sub SavePrg()
         If Not (FileInfo.FName = "") Then
-            SavePrgFile(FileInfo.FName, CrunchLinesToolStripMenuItem1.Enabled)
+            SavePrgFile(FileInfo.FName, CrunchLinesToolStripMenuItem1.Checked)
             EditInfo.ShowAll = True
         Else
             SaveToolStripMenuItem_Click(Nothing, Nothing)

@@ -470,7 +470,7 @@ Partial Public Class frmMain
             NewProjectToolStripMenuItem.Enabled = False
             OpenProjectToolStripMenuItem.Enabled = False
 
-            LoadProject(Project.ProjectName)
+            LoadProject(Project.ProjectFile)
 
         Else
 
@@ -522,7 +522,7 @@ Partial Public Class frmMain
     Private Sub SaveProjectToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles SaveProjectToolStripMenuItem.Click
 
         If Project.ProjectName <> "" Then
-            WorkDir = Path.GetDirectoryName(Project.ProjectName)
+            WorkDir = Path.GetDirectoryName(Project.ProjectFile)
             modUtility.SaveProject(Project.ProjectFile)
         End If
 
@@ -568,6 +568,258 @@ Partial Public Class frmMain
     Private Sub PasteToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles PasteToolStripMenuItem.Click
 
         modUtility.EditInsertBlock()
+
+    End Sub
+
+    Private Sub LoadToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles LoadToolStripMenuItem.Click
+
+        LoadFileFromDialog("PRG files (*.prg)|*.prg|all files (*.*)|*.*", False)
+
+    End Sub
+
+    Private Sub LoadPETSCIIToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles LoadPETSCIIToolStripMenuItem.Click
+
+        LoadFileFromDialog("PETSCII files (*.txt)|*.txt|all files (*.*)|*.*", True)
+
+    End Sub
+
+    ''' <summary>
+    ''' Load PRG and Load PETSCII: the file picked in OpenFileDialog1 is loaded as a program or, with
+    ''' isTxt, as PETSCII text.
+    ''' </summary>
+    Private Sub LoadFileFromDialog(ByVal Filter As String, ByVal isTxt As Boolean)
+
+        Dim aktFile As String
+
+        Try
+            OpenFileDialog1.InitialDirectory = WorkDir
+            OpenFileDialog1.Filter = Filter
+            OpenFileDialog1.FilterIndex = 1
+            OpenFileDialog1.FileName = ""
+            OpenFileDialog1.ShowDialog()
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information)
+        End Try
+
+        aktFile = OpenFileDialog1.FileName
+        If File.Exists(aktFile) Then
+
+            WorkDir = Path.GetDirectoryName(aktFile)
+            LoadAnyFile(aktFile, isTxt, False)
+
+            LastLoadFromImage = False
+
+        End If
+
+    End Sub
+
+    Private Sub SavePETSCIIToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles SavePETSCIIToolStripMenuItem.Click
+
+        Dim aktFile As String = ""
+
+        Try
+            SaveFileDialog1.InitialDirectory = WorkDir
+            SaveFileDialog1.Filter = "PETSCII files|*.txt|all files|*.*"
+            SaveFileDialog1.FilterIndex = 1
+            SaveFileDialog1.FileName = Path.GetFileNameWithoutExtension(modUtility.FileInfo.FName) + ".txt"
+            If SaveFileDialog1.ShowDialog() = DialogResult.OK Then aktFile = SaveFileDialog1.FileName
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information)
+            aktFile = ""
+        End Try
+
+        If aktFile <> "" Then
+
+            WorkDir = Path.GetDirectoryName(aktFile)
+            modUtility.SaveTxtFile(aktFile)
+            LastLoadFromImage = False
+
+        End If
+
+        EditInfo.ShowAll = True
+
+    End Sub
+
+    Private Sub NewSourceToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles NewSourceToolStripMenuItem.Click
+
+        modUtility.ClearSource(True)
+        BackJump.Clear()
+        SetNumberMode()
+        EditInfo.ShowAll = True
+
+    End Sub
+
+    Private Sub ExitToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles ExitToolStripMenuItem.Click
+
+        Me.Close()
+
+    End Sub
+
+    Private Sub SearchF3ToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles SearchF3ToolStripMenuItem.Click
+
+        EditSearchStart()
+
+    End Sub
+
+    Private Sub SearchAgainshiftF3ToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles SearchAgainshiftF3ToolStripMenuItem.Click
+
+        EditSearch("", True)
+
+    End Sub
+
+    Private Sub ReplaceF4ToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles ReplaceF4ToolStripMenuItem.Click
+
+        EditReplaceStart()
+
+    End Sub
+
+    Private Sub SetLoadAddressToolStripMenuItem1_Click(sender As Object, e As System.EventArgs) Handles SetLoadAddressToolStripMenuItem1.Click
+
+        ' The dialog sets myConfig.StartAdr, StartAdrInfo and FileInfo.StartPos itself.
+        dlgStartAddress.ShowDialog()
+
+    End Sub
+
+    Private Sub SyntaxCheckshiftF5ToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles SyntaxCheckshiftF5ToolStripMenuItem.Click
+
+        EditSyntaxCheck()
+
+    End Sub
+
+    Private Sub SaveRunF5ToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles SaveRunF5ToolStripMenuItem.Click
+
+        RunPrg()
+
+    End Sub
+
+    Private Sub AutoNumberingToolStripMenuItem1_Click(sender As Object, e As System.EventArgs) Handles AutoNumberingToolStripMenuItem1.Click
+
+        ' The dialog switches auto numbering on (OK) or off (Cancel) and sets the check mark.
+        dlgAuto.ShowDialog()
+
+    End Sub
+
+    Private Sub SortToolStripMenuItem1_Click(sender As Object, e As System.EventArgs) Handles SortToolStripMenuItem1.Click
+
+        EditSort()
+
+    End Sub
+
+    Private Sub RenumberToolStripMenuItem1_Click(sender As Object, e As System.EventArgs) Handles RenumberToolStripMenuItem1.Click
+
+        ' The dialog checks its four fields before it returns OK.
+        If dlgRenumber.ShowDialog() = DialogResult.OK Then
+            Renumber(CInt(dlgRenumber.txtFrom.Text), CInt(dlgRenumber.txtTo.Text), CInt(dlgRenumber.txtStart.Text), CInt(dlgRenumber.txtStep.Text), True)
+            EditInfo.ShowAll = True
+        End If
+
+    End Sub
+
+    Private Sub CompactSourceToolStripMenuItem1_Click(sender As Object, e As System.EventArgs) Handles CompactSourceToolStripMenuItem1.Click
+
+        ' Through labels and back, with crunched lines. A failed generation puts the backup back.
+        EditBackupSource()
+        GenerateLabels()
+        GenerateBasicSource(True)
+        BackJump.Clear()
+        SetNumberMode()
+        EditInfo.ShowAll = True
+
+    End Sub
+
+    Private Sub CrossReferenceListToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles CrossReferenceListToolStripMenuItem.Click
+
+        DoXRef()
+
+    End Sub
+
+    Private Sub ConvertLineToLabelsToolStripMenuItem1_Click(sender As Object, e As System.EventArgs) Handles ConvertLineToLabelsToolStripMenuItem1.Click
+
+        If EditInfo.IsLabel Then
+            ' A failed generation puts the backup back and stays in label mode.
+            EditBackupSource()
+            If GenerateBasicSource(CrunchLinesToolStripMenuItem1.Checked) Then SetNumberMode()
+        Else
+            GenerateLabels()
+            SetLabelMode()
+        End If
+        BackJump.Clear()
+        EditInfo.ShowAll = True
+
+    End Sub
+
+    Private Sub InsertTextFromClipboardToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles InsertTextFromClipboardToolStripMenuItem.Click, InsertTextFromClipboardToolStripMenuItem1.Click
+
+        EditInsertClipBoard(True, ConvertToUpperCaseToolStripMenuItem1.Checked)
+
+    End Sub
+
+    Private Sub CopyBlockToClipboardToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles CopyBlockToClipboardToolStripMenuItem.Click, CopyBlockToClipboardToolStripMenuItem1.Click
+
+        modUtility.EditCutOrCopyBlock(False)
+        EditBlockToClipboard()
+
+    End Sub
+
+    Private Sub HelpF1ToolStripMenuItem1_Click(sender As Object, e As System.EventArgs) Handles HelpF1ToolStripMenuItem1.Click
+
+        ShowHelp()
+
+    End Sub
+
+    Private Sub ShowFontF2ToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles ShowFontF2ToolStripMenuItem.Click
+
+        My.Forms.frmCharSet.Show()
+
+    End Sub
+
+    Private Sub SwitchFontsizeNUMLOCKToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles SwitchFontsizeNUMLOCKToolStripMenuItem.Click
+
+        EditChangeFontsize()
+
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the character cell under the mouse, for the context menu's jump items.
+    ''' </summary>
+    Private Sub frmMain_MouseMove(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
+
+        ContextX = Math.Truncate(e.Location.X / EditInfo.FontSize)
+        ContextY = Math.Truncate((e.Location.Y - MinY) / EditInfo.FontSize)
+
+    End Sub
+
+    Private Sub ContextMenuStrip1_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles ContextMenuStrip1.Opening
+
+        If EditInfo.IsLabel Then
+            JumpToToolStripMenuItem.Enabled = GetJumpLabel(ContextX, ContextY) <> ""
+        Else
+            JumpToToolStripMenuItem.Enabled = ContextY >= 0 And ContextY + EditInfo.OffY <= MaxEditLine AndAlso GetJumpLineNo(ContextX, ContextY) >= 0
+        End If
+        BackToLastPositionToolStripMenuItem.Enabled = BackJump.Count > 0
+
+    End Sub
+
+    Private Sub JumpToToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles JumpToToolStripMenuItem.Click
+
+        If EditInfo.IsLabel Then
+            JumpToLabel(ContextX, ContextY)
+        Else
+            JumpToLine(ContextX, ContextY)
+        End If
+
+    End Sub
+
+    Private Sub BackToLastPositionToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles BackToLastPositionToolStripMenuItem.Click
+
+        ' BackJump is a Collection, counted from 1: the last row pushed is the last item.
+        If BackJump.Count > 0 Then
+            EditInfo.Y = CInt(BackJump(BackJump.Count)) - EditInfo.OffY
+            BackJump.Remove(BackJump.Count)
+            EditInfo.X = 0
+            EditNormalize()
+            EditInfo.ShowAll = True
+        End If
 
     End Sub
 

@@ -661,6 +661,8 @@ Partial Module modUtility
         If What <> "" Then
             EditLastSearch = What
         End If
+        ' Search again before any search has nothing to look for.
+        If EditLastSearch = "" Then Exit Sub
         If Not lNext Then
             EditSearchLastX = EditInfo.X + EditInfo.OffX
             EditSearchLastY = EditInfo.Y + EditInfo.OffY

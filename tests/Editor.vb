@@ -1,5 +1,5 @@
 ' Test helper: runs the editor's main form on one UI thread, as the program does, and answers the
-' message boxes that the program shows, keeping their texts.
+' message boxes and dialogs that the program shows, keeping the messages' texts.
 Imports System.Reflection
 Imports System.Threading
 
@@ -11,7 +11,9 @@ Friend Module Editor
     Private Host As Control
     Private WithEvents Dismisser As Windows.Forms.Timer
     Public Messages As New List(Of String)
-    Public Answer As DialogResult = DialogResult.OK
+    Public Answer As DialogResult
+    ''' <summary>Fills in and closes a dialog of the program; without it, dialogs are cancelled.</summary>
+    Public Dialog As Action(Of Form)
 
     ''' <summary>Runs Action on the UI thread with the main form loaded and shown.</summary>
     Public Sub Run(ByVal Action As Action)
@@ -34,6 +36,7 @@ Friend Module Editor
         Host.Invoke(Sub()
                         Messages.Clear()
                         Answer = DialogResult.OK
+                        Dialog = Nothing
                         Try
                             Action()
                             Application.DoEvents()
@@ -55,9 +58,22 @@ Friend Module Editor
         GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main, {New KeyEventArgs(Key)})
     End Sub
 
+    ''' <summary>A double click on the character cell of the listing at column x, row y.</summary>
+    Public Sub DoubleClick(ByVal x As Integer, ByVal y As Integer)
+        Dim Size As Integer = modUtility.EditInfo.FontSize
+        Dim Where As New MouseEventArgs(MouseButtons.Left, 2, x * Size + 1, Field("MinY") + y * Size + 1, 0)
+        For Each Name In {"OnMouseClick", "OnMouseDoubleClick"}
+            GetType(Control).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main, {Where})
+        Next
+    End Sub
+
     ''' <summary>Calls a private member of the main form, such as a menu item's handler.</summary>
     Public Function CallMain(ByVal Name As String, ParamArray Args() As Object) As Object
         Return GetType(frmMain).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(Main, Args)
+    End Function
+
+    Public Function Field(ByVal Name As String) As Object
+        Return GetType(frmMain).GetField(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Main)
     End Function
 
     ''' <summary>Replaces the listing by the given lines, read as the program reads a text file.</summary>
@@ -68,15 +84,26 @@ Friend Module Editor
     End Sub
 
     Public Function Text() As String()
-        Return modUtility.EditLines.Take(modUtility.MaxEditLine + 1).Select(Function(l) l.Line).ToArray()
+        Return modUtility.EditLines.Take(modUtility.MaxEditLine + 1).Select(Function(l) l.Line.TrimEnd).Where(Function(l) l <> "").ToArray()
+    End Function
+
+    ''' <summary>The row of the cursor in the listing.</summary>
+    Public Function Row() As Integer
+        Return modUtility.EditInfo.Y + modUtility.EditInfo.OffY
     End Function
 
     Private Sub Dismisser_Tick(sender As Object, e As EventArgs) Handles Dismisser.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
             If f.Modal AndAlso f IsNot Main Then
-                Dim Field = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                Messages.Add(If(Field Is Nothing, f.Name, CStr(Field.GetValue(f))))
-                f.DialogResult = If(Field Is Nothing, DialogResult.Cancel, Answer)
+                Dim Text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                If Text IsNot Nothing Then
+                    Messages.Add(CStr(Text.GetValue(f)))
+                    f.DialogResult = Answer
+                ElseIf Dialog IsNot Nothing Then
+                    Dialog(f)
+                Else
+                    f.DialogResult = DialogResult.Cancel
+                End If
             End If
         Next
     End Sub

@@ -1,0 +1,120 @@
+Imports System.Threading
+
+Public Class EditorTests
+
+    Private Shared Function Temp(ByVal Name As String) As String
+        Dim FName As String = Path.Combine(Path.GetTempPath(), "basedit-" & Name)
+        File.Delete(FName)
+        Return FName
+    End Function
+
+    <Fact>
+    Public Sub F9SavesTheListingAsPrg()
+        Dim Name As String = Temp("f9.prg")
+        Editor.Run(Sub()
+                       Editor.Listing("10 PRINT ""HELLO""")
+                       modUtility.FileInfo.FName = Name
+                       Editor.Press(Keys.F9)
+                   End Sub)
+        Assert.Equal(New Byte() {1, 8, 15, 8, 10, 0, &H99, 32, 34, 72, 69, 76, 76, 79, 34, 0, 0, 0}, File.ReadAllBytes(Name))
+    End Sub
+
+    <Fact>
+    Public Sub F9InLabelModeCrunchesOnlyWhileCrunchLinesIsTicked()
+        Dim Crunched As String = Temp("crunched.prg"), Plain As String = Temp("plain.prg")
+        Editor.Run(Sub()
+                       Editor.Listing("10 A=1", "20 B=2", "30 GOTO 10")
+                       Editor.CallMain("ConvertLineToLabelsToolStripMenuItem1_Click", Nothing, Nothing)
+                       modUtility.FileInfo.FName = Crunched
+                       Editor.Press(Keys.F9)
+                       Editor.Main.CrunchLinesToolStripMenuItem1.Checked = False
+                       modUtility.FileInfo.FName = Plain
+                       Editor.Press(Keys.F9)
+                       Editor.Main.CrunchLinesToolStripMenuItem1.Checked = True
+                   End Sub)
+        Assert.True(File.ReadAllBytes(Crunched).Length < File.ReadAllBytes(Plain).Length)
+    End Sub
+
+    <Fact>
+    Public Sub F5SavesAndHandsTheProgramToTheEmulator()
+        Dim Name As String = Temp("f5.prg")
+        Dim Emulator As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../src/bin/Debug/net48/Emulator.exe"))
+        Dim Log As String = Path.Combine(Path.GetDirectoryName(Emulator), "emulator.log")
+        File.Delete(Log)
+        Editor.Run(Sub()
+                       Editor.Listing("10 PRINT 1")
+                       modUtility.FileInfo.FName = Name
+                       modUtility.myConfig.Emu(0) = Emulator
+                       Editor.Press(Keys.F5)
+                       modUtility.myConfig.Emu(0) = ""
+                   End Sub)
+        For i As Integer = 1 To 100
+            If File.Exists(Log) Then Exit For
+            Thread.Sleep(100)
+        Next
+        Thread.Sleep(200)
+        Assert.Equal({"args: " & Name, "program: " & Name, "load address: $0801", "length: 10"},
+                     File.ReadAllLines(Log))
+    End Sub
+
+    <Fact>
+    Public Sub F5WithoutAnEmulatorOnlyTellsSo()
+        Editor.Run(Sub()
+                       Editor.Listing("10 PRINT 1")
+                       modUtility.myConfig.Emu(0) = ""
+                       Editor.Press(Keys.F5)
+                   End Sub)
+        Assert.Equal({"No emulator configured (EMU in BasEdit.ini)!"}, Editor.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub F8ShowsChecksumsBesideTheText()
+        Dim Width As Integer
+        Editor.Run(Sub()
+                       Width = modUtility.EditInfo.MaxX
+                       Editor.Dialog = Sub(f) CType(f, dlgProofReader).OK_Button.PerformClick()
+                       Editor.Press(Keys.F8)
+                   End Sub)
+        Assert.True(modUtility.ProofEnabled)
+        Assert.Equal(Width - modUtility.EditCalcProof("1 ", 1).Length, modUtility.EditInfo.MaxX)
+        Editor.Run(Sub()
+                       Editor.Dialog = Sub(f) CType(f, dlgProofReader).Cancel_Button.PerformClick()
+                       Editor.Press(Keys.F8)
+                   End Sub)
+        Assert.False(modUtility.ProofEnabled)
+    End Sub
+
+    <Fact>
+    Public Sub DoubleClickOnAJumpTargetGoesThereAndJumpBackReturns()
+        Editor.Run(Sub()
+                       Editor.Listing("10 PRINT 1", "20 GOTO 40", "30 END", "40 GOSUB 30")
+                       Editor.DoubleClick(9, 1)
+                       Assert.Equal(3, Editor.Row())
+                       Editor.CallMain("BackToLastPositionToolStripMenuItem_Click", Nothing, Nothing)
+                       Assert.Equal(1, Editor.Row())
+                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DoubleClickOnALabelGoesToIt()
+        Editor.Run(Sub()
+                       Editor.Listing("10 PRINT 1", "20 GOTO 40", "30 END", "40 GOSUB 30")
+                       Editor.CallMain("ConvertLineToLabelsToolStripMenuItem1_Click", Nothing, Nothing)
+                       Dim Lines = Editor.Text()
+                       Dim Goto40 As Integer = Array.FindIndex(modUtility.EditLines, Function(l) l IsNot Nothing AndAlso l.Line.Contains("LBL40") AndAlso Not l.Line.StartsWith("LBL40"))
+                       Editor.DoubleClick(modUtility.EditLines(Goto40).Line.IndexOf("LBL40") + 2, Goto40)
+                       Assert.StartsWith("LBL40:", modUtility.EditLines(Editor.Row()).Line)
+                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SearchAgainBeforeAnySearchDoesNothing()
+        Editor.Run(Sub()
+                       Editor.Listing("10 PRINT 1")
+                       modUtility.EditLastSearch = Nothing
+                       Editor.Press(Keys.F3 Or Keys.Shift)
+                   End Sub)
+        Assert.Empty(Editor.Messages)
+    End Sub
+
+End Class
