@@ -255,6 +255,7 @@ Public Class clsDxx
         ' Reformats a D64 to the empty state
 
         InitD64()
+        DiskType = DiskTypeEnum.D64
 
         RealFilename = FName
 
@@ -282,6 +283,7 @@ Public Class clsDxx
         Dim Counter As Integer
 
         InitD71()
+        DiskType = DiskTypeEnum.D71
 
         RealFilename = FName
 
@@ -315,6 +317,7 @@ Public Class clsDxx
         ' Reformats a D81 to the empty state
 
         InitD81()
+        DiskType = DiskTypeEnum.D81
 
         RealFilename = FName
 
@@ -480,10 +483,9 @@ Public Class clsDxx
 
         Dim Temp As New clsDirEntry
 
+        ' The link track and sector belong to the directory sector, not to the entry: they stay.
         If (Nr1 >= 0 And Nr2 >= 0 And Nr1 < DirEntries And Nr2 < DirEntries) Then
             With Temp
-                .LinkTrack = Directory(Nr1).LinkTrack
-                .LinkSector = Directory(Nr1).LinkSector
                 .FileType = Directory(Nr1).FileType
                 .FileLocked = Directory(Nr1).FileLocked
                 .FileScratched = Directory(Nr1).FileScratched
@@ -499,8 +501,6 @@ Public Class clsDxx
                 .TrackList = Directory(Nr1).TrackList
             End With
             With Directory(Nr1)
-                .LinkTrack = Directory(Nr2).LinkTrack
-                .LinkSector = Directory(Nr2).LinkSector
                 .FileType = Directory(Nr2).FileType
                 .FileLocked = Directory(Nr2).FileLocked
                 .FileScratched = Directory(Nr2).FileScratched
@@ -516,8 +516,6 @@ Public Class clsDxx
                 .TrackList = Directory(Nr2).TrackList
             End With
             With Directory(Nr2)
-                .LinkTrack = Temp.LinkTrack
-                .LinkSector = Temp.LinkSector
                 .FileType = Temp.FileType
                 .FileLocked = Temp.FileLocked
                 .FileScratched = Temp.FileScratched
@@ -653,6 +651,8 @@ Public Class clsDxx
         If (Data.Length = 0) Then
             Res = False
         Else
+            ' SaveFile leaves out the last element, the spare one of TokenizeProg's arrays.
+            ReDim Preserve Data(Data.Length)
             Res = SaveFile(OrgName, Data, 2)
         End If
         Return (Res)
@@ -714,6 +714,7 @@ Public Class clsDxx
                         OccupySector(NextFreeTrack, NextFreeSector)
                         CntEntries += 8
                         DirEntries += 8
+                        NewDirEntries(CntEntries)
                         FoundIndex = CntEntries
                         FoundEntry = True
                     Else
@@ -753,6 +754,18 @@ Public Class clsDxx
     End Function
 
 
+    ' Creates the eight empty entries of a directory sector that starts at index First.
+    Private Sub NewDirEntries(ByVal First As Integer)
+
+        ReDim Preserve Directory(First + 8)
+        For Cnt As Integer = First To First + 7
+            Directory(Cnt) = New clsDirEntry
+            Directory(Cnt).Clear()
+        Next
+
+    End Sub
+
+
     Public Function DelFile(ByVal FName As String) As Boolean
 
         Dim FileIndex As Integer
@@ -787,7 +800,7 @@ Public Class clsDxx
             SaveDirectory()
 
             ' Calculate free blocks
-            FreeBlocks = BAM.GetFreeBlocks(TracksPerSide)
+            FreeBlocks = BAM.GetFreeBlocks(Tracks)
             SaveDxx()
 
         End If
@@ -870,12 +883,12 @@ Public Class clsDxx
 
         Targ = CalcSector(Track, Sector) * SectorSize
 
-        ' Do I have to create a chain?
-        If (Anz < 254) Then
+        ' Do I have to create a chain? SaveFile clears NextFreeTrack for the last block.
+        If (NextFreeTrack = 0) Then
 
-            ' No, then fill 2 bytes
+            ' No, then fill 2 bytes: no next track, and the index of the last used byte
             RawData(Targ) = 0
-            RawData(Targ + 1) = CByte(Anz + 2)
+            RawData(Targ + 1) = CByte(Anz + 1)
 
         Else
             RawData(Targ) = NextFreeTrack
@@ -992,6 +1005,7 @@ Public Class clsDxx
 
                                 CntEntries += 8
                                 DirEntries += 8
+                                NewDirEntries(CntEntries)
                                 FileIndex = CntEntries
                                 FileFound = True
                             Else
@@ -1071,6 +1085,7 @@ Public Class clsDxx
                         NextSector = NextFreeSector
                         Cnt += 254
                     Else
+                        NextFreeTrack = 0
                         WriteBlock(Data, Cnt, Size - Cnt, NextTrack, NextSector)
                         Cnt = Size
                     End If
@@ -1116,7 +1131,7 @@ Public Class clsDxx
 
         BAM.BAMTracks(Track).SecData(Sector) = True
         BAM.BAMTracks(Track).Encode()
-        BAM.SaveBAM(RawData, CalcSector(BAMTrack1, BAMSector1) * SectorSize, CalcSector(BAMTrack2, BAMSector2) * SectorSize, TrackTable, DiskType)
+        BAM.SaveBAM(RawData, CalcSector(BAMTrack1, BAMSector1) * SectorSize, CalcSector(BAMTrack2, BAMSector2) * SectorSize, TrackTable, DiskType, CalcSector(InfoTrack, InfoSector) * SectorSize)
 
     End Sub
 
@@ -1125,7 +1140,7 @@ Public Class clsDxx
 
         BAM.BAMTracks(Track).SecData(Sector) = False
         BAM.BAMTracks(Track).Encode()
-        BAM.SaveBAM(RawData, CalcSector(BAMTrack1, BAMSector1) * SectorSize, CalcSector(BAMTrack2, BAMSector2) * SectorSize, TrackTable, DiskType)
+        BAM.SaveBAM(RawData, CalcSector(BAMTrack1, BAMSector1) * SectorSize, CalcSector(BAMTrack2, BAMSector2) * SectorSize, TrackTable, DiskType, CalcSector(InfoTrack, InfoSector) * SectorSize)
 
     End Sub
 
@@ -1172,7 +1187,7 @@ Public Class clsDxx
         Dim FoundTrack As Boolean = False
         Dim SectorFinished As Boolean
         Dim Interleave As Byte
-        Dim Track, Sector As Byte
+        Dim Track, Sector, StartSector As Byte
 
         Track = FirstTrack
         Sector = FirstSector
@@ -1229,7 +1244,7 @@ Public Class clsDxx
                     If (Track < DirTrack) Then
                         Track -= 1
                         If (Track = 0) Then
-                            Track = 19
+                            Track = DirTrack + 1
                         End If
                     Else
                         Track += 1
@@ -1252,15 +1267,18 @@ Public Class clsDxx
                     End If
                 End If
 
+                ' The track has a free sector, so the scan ends at the latest when it comes round to
+                ' the sector it started from.
+                StartSector = Sector
                 Do While (Not SectorFinished And Not FoundTrack)
                     SectorFinished = CheckSector(Track, Sector)
                     If Not (SectorFinished) Then
                         Sector += CType(1, Byte)
                         If (Sector >= TrackTable(Track)) Then
                             Sector -= CType(TrackTable(Track), Byte)
-                            If (Sector = FirstSector) Then
-                                FoundTrack = True
-                            End If
+                        End If
+                        If (Sector = StartSector) Then
+                            FoundTrack = True
                         End If
                     End If
                 Loop

@@ -474,8 +474,8 @@ Partial Public Class frmDiskManager
 
                 Case Keys.Enter
                     If lEdit Then
-                        ' The row number minus the 2 header rows is passed as the entry index.
-                        DiskImage.ChangeName(AktY1 - 2, FName)
+                        ' The entry shown on the current row is renamed.
+                        DiskImage.ChangeName(DirIndex(AktY1), FName)
                         lEdit = False
                         lDirty = True
                     Else
@@ -666,7 +666,7 @@ Partial Public Class frmDiskManager
 
                     '(+) DOWN
                     If AktY1 < MaxEntry + 1 Then
-                        DiskImage.SwapDirEntries(AktY1 - 2, AktY1 - 1)
+                        DiskImage.SwapDirEntries(DirIndex(AktY1), DirIndex(AktY1 + 1))
                         AktY1 = AktY1 + 1
                         If AktY1 > OffY1 + MaxY + 1 Then
                             OffY1 = AktY1 - MaxY - 1
@@ -678,7 +678,7 @@ Partial Public Class frmDiskManager
 
                     '(-) UP
                     If AktY1 > 2 Then
-                        DiskImage.SwapDirEntries(AktY1 - 2, AktY1 - 3)
+                        DiskImage.SwapDirEntries(DirIndex(AktY1), DirIndex(AktY1 - 1))
                         AktY1 = AktY1 - 1
                         If AktY1 < OffY1 + 2 Then
                             OffY1 = AktY1 - 2
@@ -735,7 +735,8 @@ Partial Public Class frmDiskManager
                 Case 65
 
                     '(A)DD
-                    If Not DiskImage.CopyToDisk(HostName, AktDir & PathSeparator & HostName) Then
+                    ' HostName is the name as shown; the file is the one on that row of the host pane.
+                    If Not DiskImage.CopyToDisk(HostName, files.Item(AktY2 - 2)) Then
                         MsgBox("Error while copying to diskimage!", MsgBoxStyle.Information)
                     End If
                     lDirty = True
@@ -751,6 +752,26 @@ Partial Public Class frmDiskManager
         End If
 
     End Sub
+    ''' <summary>
+    ''' The Directory index of the entry shown on screen row Row (the first entry is on row 2), or
+    ''' -1. Scratched entries have no row.
+    ''' </summary>
+    Private Function DirIndex(ByVal Row As Integer) As Integer
+        For i As Integer = 0 To DiskImage.DirEntries - 1
+            If Not DiskImage.Directory(i).FileScratched Then
+                If Row = 2 Then Return i
+                Row = Row - 1
+            End If
+        Next
+        Return -1
+    End Function
+
+    Private Sub frmDiskManager_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        ' Load switched the writes to the image file off; Ok and Cancel switch them on again, and
+        ' so does closing the window any other way.
+        DiskImage.RealSave = True
+    End Sub
+
     Private Function AddKey(ByVal sOrg As String, ByVal AscKey As Integer) As String
         ' Names are limited to 16 characters, and extra keys are dropped. A key only moves the
         ' cursor when it was inserted.

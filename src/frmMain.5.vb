@@ -381,8 +381,7 @@ Partial Public Class frmMain
             SaveFileDialog1.Filter = "Dxx files|*.d*|all files|*.*"
             SaveFileDialog1.FilterIndex = 1
             SaveFileDialog1.FileName = "Empty.d64"
-            SaveFileDialog1.ShowDialog()
-            aktFile = SaveFileDialog1.FileName
+            If SaveFileDialog1.ShowDialog() = DialogResult.OK Then aktFile = SaveFileDialog1.FileName
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information)
             aktFile = ""
