@@ -79,7 +79,7 @@ Friend Module Editor
     ''' <summary>Replaces the listing by the given lines, read as the program reads a text file.</summary>
     Public Sub Listing(ParamArray Lines() As String)
         Dim Name As String = Path.Combine(Path.GetTempPath(), "basedit-listing.txt")
-        File.WriteAllText(Name, String.Join(vbCrLf, Lines) & vbCrLf)
+        File.WriteAllBytes(Name, (String.Join(vbCrLf, Lines) & vbCrLf).Select(Function(c) CByte(Asc(c))).ToArray())
         CallMain("LoadAnyFile", Name, True, False)
     End Sub
 

@@ -117,4 +117,71 @@ Public Class EditorTests
         Assert.Empty(Editor.Messages)
     End Sub
 
+    <Fact>
+    Public Sub F5OnAProgramFromTheImageSavesThereAndHandsOverTheEntry()
+        Dim Image As String = Temp("run.d64")
+        Dim Emulator As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../src/bin/Debug/net48/Emulator.exe"))
+        Dim Log As String = Path.Combine(Path.GetDirectoryName(Emulator), "emulator.log")
+        File.Delete(Log)
+        modDisk.CreateEmptyDisk(Image)
+        modDisk.DiskImage.SaveFile("HELLO", {1, 8, 7, 8, 10, 0, &H80, 0, 0, 0, 0}, 2)
+        Editor.Run(Sub()
+                       modDisk.OpenDisk(Image)
+                       modDisk.DiskSelType = 2
+                       Editor.CallMain("LoadAnyDiskFile", "HELLO", False, False)
+                       modUtility.LastLoadFromImage = True
+                       Editor.Listing("10 PRINT 1")
+                       modUtility.FileInfo.FName = "HELLO"
+                       modUtility.myConfig.Emu(0) = Emulator
+                       Editor.Press(Keys.F5)
+                       modUtility.myConfig.Emu(0) = ""
+                       modUtility.LastLoadFromImage = False
+                       modDisk.DiskOpen = False
+                   End Sub)
+        For i As Integer = 1 To 100
+            If File.Exists(Log) Then Exit For
+            Thread.Sleep(100)
+        Next
+        Thread.Sleep(200)
+        Assert.Equal({"args: " & Image & ":hello", "program: " & Image & ":hello", "load address: $0801", "length: 10"},
+                     File.ReadAllLines(Log))
+    End Sub
+
+    <Fact>
+    Public Sub NewProjectAndSaveAllUseTheProjectFile()
+        Dim Folder As String = Path.Combine(Path.GetTempPath(), "basedit-project")
+        Directory.CreateDirectory(Folder)
+        Dim Lines() As String = Nothing
+        Editor.Run(Sub()
+                       Dim Current As String = Environment.CurrentDirectory
+                       Environment.CurrentDirectory = Folder
+                       modUtility.WorkDir = Folder
+                       Editor.Listing("10 PRINT 1")
+                       Editor.Dialog = Sub(f) CType(f, dlgProject).OK_Button.PerformClick()
+                       Editor.CallMain("NewProjectToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+                       Lines = Editor.Text()
+                       modUtility.WorkDir = Path.GetTempPath()
+                       Editor.CallMain("SaveProjectToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+                       Editor.CallMain("CloseToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+                       Environment.CurrentDirectory = Current
+                   End Sub)
+        Assert.Contains(Lines, Function(l) l.Contains("PRINT"))
+        Assert.Equal(Folder, modUtility.WorkDir)
+    End Sub
+
+    <Fact>
+    Public Sub ProjectAsciiTokenizerKeepsTheBasicTokens()
+        Editor.Run(Sub()
+                       Dim Project As dlgProject = BasEdit.My.MyProject.Forms.dlgProject
+                       Editor.Dialog = Sub(f)
+                                           Project.OpenFileDialog1.FileName = modUtility.myConfig.PetCat
+                                           f.DialogResult = DialogResult.OK
+                                       End Sub
+                       GetType(dlgProject).GetMethod("Button4_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Project, {Nothing, EventArgs.Empty})
+                       Assert.Empty(Editor.Messages)
+                   End Sub)
+        Dim Indent As Integer = 0
+        Assert.Contains(CStr(Chr(&H99)), modUtility.TokenizeLine("print 1", False, Indent))
+    End Sub
+
 End Class
