@@ -244,30 +244,40 @@ Partial Public Class frmMain
 
     Private Sub SaveToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles SaveToolStripMenuItem.Click
 
+        Dim aktFile As String = SaveFileFromDialog("PRG files|*.prg|all files|*.*", ".prg")
+
+        If aktFile <> "" Then
+            SavePrgFile(aktFile, CrunchLinesToolStripMenuItem1.Checked)
+            LastLoadFromImage = False
+        End If
+
+        EditInfo.ShowAll = True
+
+    End Sub
+
+    ''' <summary>
+    ''' Save PRG and Save PETSCII: the file picked in SaveFileDialog1 (offered: the current file's
+    ''' base name with Extension), or "" when the dialog is cancelled. WorkDir follows the pick.
+    ''' </summary>
+    Private Function SaveFileFromDialog(ByVal Filter As String, ByVal Extension As String) As String
+
         Dim aktFile As String = ""
 
         Try
             SaveFileDialog1.InitialDirectory = WorkDir
-            SaveFileDialog1.Filter = "PRG files|*.prg|all files|*.*"
+            SaveFileDialog1.Filter = Filter
             SaveFileDialog1.FilterIndex = 1
-            SaveFileDialog1.FileName = Path.GetFileNameWithoutExtension(modUtility.FileInfo.FName) + ".prg"
+            SaveFileDialog1.FileName = Path.GetFileNameWithoutExtension(modUtility.FileInfo.FName) + Extension
             If SaveFileDialog1.ShowDialog() = DialogResult.OK Then aktFile = SaveFileDialog1.FileName
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information)
             aktFile = ""
         End Try
 
-        If aktFile <> "" Then
+        If aktFile <> "" Then WorkDir = Path.GetDirectoryName(aktFile)
+        Return aktFile
 
-            WorkDir = Path.GetDirectoryName(aktFile)
-            SavePrgFile(aktFile, CrunchLinesToolStripMenuItem1.Checked)
-            LastLoadFromImage = False
-
-        End If
-
-        EditInfo.ShowAll = True
-
-    End Sub
+    End Function
 
     Private Sub ProofreaderF8ToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles ProofreaderF8ToolStripMenuItem.Click
 
@@ -614,25 +624,11 @@ Partial Public Class frmMain
 
     Private Sub SavePETSCIIToolStripMenuItem_Click(sender As Object, e As System.EventArgs) Handles SavePETSCIIToolStripMenuItem.Click
 
-        Dim aktFile As String = ""
-
-        Try
-            SaveFileDialog1.InitialDirectory = WorkDir
-            SaveFileDialog1.Filter = "PETSCII files|*.txt|all files|*.*"
-            SaveFileDialog1.FilterIndex = 1
-            SaveFileDialog1.FileName = Path.GetFileNameWithoutExtension(modUtility.FileInfo.FName) + ".txt"
-            If SaveFileDialog1.ShowDialog() = DialogResult.OK Then aktFile = SaveFileDialog1.FileName
-        Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.Information)
-            aktFile = ""
-        End Try
+        Dim aktFile As String = SaveFileFromDialog("PETSCII files|*.txt|all files|*.*", ".txt")
 
         If aktFile <> "" Then
-
-            WorkDir = Path.GetDirectoryName(aktFile)
             modUtility.SaveTxtFile(aktFile)
             LastLoadFromImage = False
-
         End If
 
         EditInfo.ShowAll = True

@@ -8,6 +8,24 @@ Public Class EditorTests
         Return FName
     End Function
 
+    ''' <summary>Runs Action with the emulator stand-in as EMU and returns what it logged.</summary>
+    Private Shared Function EmulatorLog(ByVal Action As Action) As String()
+        Dim Emulator As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../src/bin/Debug/net48/Emulator.exe"))
+        Dim Log As String = Path.Combine(Path.GetDirectoryName(Emulator), "emulator.log")
+        File.Delete(Log)
+        Editor.Run(Sub()
+                       modUtility.myConfig.Emu(0) = Emulator
+                       Action()
+                       modUtility.myConfig.Emu(0) = ""
+                   End Sub)
+        For i As Integer = 1 To 100
+            If File.Exists(Log) Then Exit For
+            Thread.Sleep(100)
+        Next
+        Thread.Sleep(200)
+        Return File.ReadAllLines(Log)
+    End Function
+
     <Fact>
     Public Sub F9SavesTheListingAsPrg()
         Dim Name As String = Temp("f9.prg")
@@ -38,23 +56,12 @@ Public Class EditorTests
     <Fact>
     Public Sub F5SavesAndHandsTheProgramToTheEmulator()
         Dim Name As String = Temp("f5.prg")
-        Dim Emulator As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../src/bin/Debug/net48/Emulator.exe"))
-        Dim Log As String = Path.Combine(Path.GetDirectoryName(Emulator), "emulator.log")
-        File.Delete(Log)
-        Editor.Run(Sub()
-                       Editor.Listing("10 PRINT 1")
-                       modUtility.FileInfo.FName = Name
-                       modUtility.myConfig.Emu(0) = Emulator
-                       Editor.Press(Keys.F5)
-                       modUtility.myConfig.Emu(0) = ""
-                   End Sub)
-        For i As Integer = 1 To 100
-            If File.Exists(Log) Then Exit For
-            Thread.Sleep(100)
-        Next
-        Thread.Sleep(200)
-        Assert.Equal({"args: " & Name, "program: " & Name, "load address: $0801", "length: 10"},
-                     File.ReadAllLines(Log))
+        Dim Log() As String = EmulatorLog(Sub()
+                                              Editor.Listing("10 PRINT 1")
+                                              modUtility.FileInfo.FName = Name
+                                              Editor.Press(Keys.F5)
+                                          End Sub)
+        Assert.Equal({"args: " & Name, "program: " & Name, "load address: $0801", "length: 10"}, Log)
     End Sub
 
     <Fact>
@@ -120,31 +127,20 @@ Public Class EditorTests
     <Fact>
     Public Sub F5OnAProgramFromTheImageSavesThereAndHandsOverTheEntry()
         Dim Image As String = Temp("run.d64")
-        Dim Emulator As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../src/bin/Debug/net48/Emulator.exe"))
-        Dim Log As String = Path.Combine(Path.GetDirectoryName(Emulator), "emulator.log")
-        File.Delete(Log)
         modDisk.CreateEmptyDisk(Image)
         modDisk.DiskImage.SaveFile("HELLO", {1, 8, 7, 8, 10, 0, &H80, 0, 0, 0, 0}, 2)
-        Editor.Run(Sub()
-                       modDisk.OpenDisk(Image)
-                       modDisk.DiskSelType = 2
-                       Editor.CallMain("LoadAnyDiskFile", "HELLO", False, False)
-                       modUtility.LastLoadFromImage = True
-                       Editor.Listing("10 PRINT 1")
-                       modUtility.FileInfo.FName = "HELLO"
-                       modUtility.myConfig.Emu(0) = Emulator
-                       Editor.Press(Keys.F5)
-                       modUtility.myConfig.Emu(0) = ""
-                       modUtility.LastLoadFromImage = False
-                       modDisk.DiskOpen = False
-                   End Sub)
-        For i As Integer = 1 To 100
-            If File.Exists(Log) Then Exit For
-            Thread.Sleep(100)
-        Next
-        Thread.Sleep(200)
-        Assert.Equal({"args: " & Image & ":hello", "program: " & Image & ":hello", "load address: $0801", "length: 10"},
-                     File.ReadAllLines(Log))
+        Dim Log() As String = EmulatorLog(Sub()
+                                              modDisk.OpenDisk(Image)
+                                              modDisk.DiskSelType = 2
+                                              Editor.CallMain("LoadAnyDiskFile", "HELLO", False, False)
+                                              modUtility.LastLoadFromImage = True
+                                              Editor.Listing("10 PRINT 1")
+                                              modUtility.FileInfo.FName = "HELLO"
+                                              Editor.Press(Keys.F5)
+                                              modUtility.LastLoadFromImage = False
+                                              modDisk.DiskOpen = False
+                                          End Sub)
+        Assert.Equal({"args: " & Image & ":hello", "program: " & Image & ":hello", "load address: $0801", "length: 10"}, Log)
     End Sub
 
     <Fact>
