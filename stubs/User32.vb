@@ -15,12 +15,12 @@ Friend Module User32
         Array.Clear(KeyStates, 0, KeyStates.Length)
 
         Dim Modifiers As Keys = Control.ModifierKeys
-        For Each Pair In {({Keys.Shift, Keys.ShiftKey, Keys.LShiftKey, Keys.RShiftKey}),
+        For Each Group In {({Keys.Shift, Keys.ShiftKey, Keys.LShiftKey, Keys.RShiftKey}),
                           ({Keys.Control, Keys.ControlKey, Keys.LControlKey, Keys.RControlKey}),
                           ({Keys.Alt, Keys.Menu, Keys.LMenu, Keys.RMenu})}
-            If (Modifiers And Pair(0)) = Pair(0) Then
+            If (Modifiers And Group(0)) = Group(0) Then
                 For i As Integer = 1 To 3
-                    KeyStates(Pair(i)) = &H80
+                    KeyStates(Group(i)) = &H80
                 Next
             End If
         Next

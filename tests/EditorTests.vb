@@ -107,7 +107,6 @@ Public Class EditorTests
         Editor.Run(Sub()
                        Editor.Listing("10 PRINT 1", "20 GOTO 40", "30 END", "40 GOSUB 30")
                        Editor.CallMain("ConvertLineToLabelsToolStripMenuItem1_Click", Nothing, Nothing)
-                       Dim Lines = Editor.Text()
                        Dim Goto40 As Integer = Array.FindIndex(modUtility.EditLines, Function(l) l IsNot Nothing AndAlso l.Line.Contains("LBL40") AndAlso Not l.Line.StartsWith("LBL40"))
                        Editor.DoubleClick(modUtility.EditLines(Goto40).Line.IndexOf("LBL40") + 2, Goto40)
                        Assert.StartsWith("LBL40:", modUtility.EditLines(Editor.Row()).Line)
