@@ -862,7 +862,7 @@ Public Class clsDxx
                     NumBytes += 254
                 Else
                     ' Increment filesize
-                    NumBytes += CInt(RawData(FilePtr + 1)) - 2
+                    NumBytes += CInt(RawData(FilePtr + 1)) - 1
                     ' This is the end of the file
                     IsLastBlock = True
                 End If

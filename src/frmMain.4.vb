@@ -46,6 +46,8 @@ Partial Public Class frmMain
 
         Select Case e.KeyCode
             Case Keys.Home
+                ' With Alt held, Home only inserts its code below, at the cursor.
+                If Modifier >= 4 Then Exit Select
                 EditInfo.X = 0
                 If Modifier = 1 Then
                     Shift = True

@@ -470,19 +470,20 @@ Partial Module modUtility
         wProject.WriteLine("Extended = " & CStr(IIf(Project.UseExtended = True, "1", "0")))
         wProject.Close()
         Project.ProjectFile = FName
+        ' The text and PRG files go where LoadProject reads them from.
         If EditInfo.IsLabel Then
-            SaveTxtFile(Project.txtName)
+            SaveTxtFile(NormalizeSeparator(WorkDir & "\" & Project.txtName))
         Else
             ' In number mode, labels are generated only for the text file. The source is then
             ' restored and IsLabel is reset, so the editor stays in number mode.
             EditBackupSource()
             GenerateLabels()
-            SaveTxtFile(Project.txtName)
+            SaveTxtFile(NormalizeSeparator(WorkDir & "\" & Project.txtName))
             EditInfo.IsLabel = False
             EditRestoreSource()
         End If
         ' The PRG file is written in both modes.
-        SavePrgFile(Project.prgName, True)
+        SavePrgFile(NormalizeSeparator(WorkDir & "\" & Project.prgName), True)
     End Sub
 
     Public Function BasVal(ByVal Value As String) As Integer

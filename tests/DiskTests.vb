@@ -36,6 +36,7 @@ Public Class DiskTests
             Assert.Equal(Program(Sizes(i)).Take(Sizes(i)), Image.GetFile("PROG" & i))
         Next
         Assert.Equal(New Byte() {1, 8, 42, 43}, Image.GetFile("HOST"))
+        Assert.Equal(Sizes.Concat({4}), Image.Directory.Take(Sizes.Length + 1).Select(Function(d) d.NumBytes))
         Dim Used As Integer = Sizes.Sum(Function(s) (s + 253) \ 254) + 1
         Assert.Equal(If(Extension = ".d64", 664, 3160) - Used, Image.FreeBlocks)
         If Extension = ".d81" Then Assert.All(Image.RawData.Take(256), Sub(b) Assert.Equal(0, CInt(b)))

@@ -143,25 +143,41 @@ Public Class EditorTests
     End Sub
 
     <Fact>
-    Public Sub NewProjectAndSaveAllUseTheProjectFile()
+    Public Sub SaveAllThenOpenProjectGivesBackTheListing()
         Dim Folder As String = Path.Combine(Path.GetTempPath(), "basedit-project")
+        If Directory.Exists(Folder) Then Directory.Delete(Folder, True)
         Directory.CreateDirectory(Folder)
         Dim Lines() As String = Nothing
         Editor.Run(Sub()
-                       Dim Current As String = Environment.CurrentDirectory
-                       Environment.CurrentDirectory = Folder
                        modUtility.WorkDir = Folder
-                       Editor.Listing("10 PRINT 1")
                        Editor.Dialog = Sub(f) CType(f, dlgProject).OK_Button.PerformClick()
                        Editor.CallMain("NewProjectToolStripMenuItem_Click", Nothing, EventArgs.Empty)
-                       Lines = Editor.Text()
+                       Editor.Listing("10 PRINT 1")
                        modUtility.WorkDir = Path.GetTempPath()
                        Editor.CallMain("SaveProjectToolStripMenuItem_Click", Nothing, EventArgs.Empty)
                        Editor.CallMain("CloseToolStripMenuItem_Click", Nothing, EventArgs.Empty)
-                       Environment.CurrentDirectory = Current
+                       Editor.Dialog = Sub(f)
+                                           Editor.Main.OpenFileDialog1.FileName = Path.Combine(Folder, "New.cbe")
+                                           f.DialogResult = DialogResult.OK
+                                       End Sub
+                       Editor.CallMain("OpenProjectToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+                       Lines = Editor.Text()
+                       Editor.CallMain("CloseToolStripMenuItem_Click", Nothing, EventArgs.Empty)
                    End Sub)
         Assert.Contains(Lines, Function(l) l.Contains("PRINT"))
-        Assert.Equal(Folder, modUtility.WorkDir)
+    End Sub
+
+    <Fact>
+    Public Sub AltHomeInsertsItsCodeAtTheCursor()
+        Dim Line As String = Nothing
+        Editor.Run(Sub()
+                       Editor.Listing("10 PRINT """)
+                       Editor.Press(Keys.End)
+                       Editor.Press(Keys.Home Or Keys.Alt)
+                       Editor.Press(Keys.D2 Or Keys.Alt)
+                       Line = modUtility.EditLines(0).Line
+                   End Sub)
+        Assert.Equal("10 PRINT """ & Chr(19) & Chr(5), Line)
     End Sub
 
     <Fact>
