@@ -415,12 +415,8 @@ Public Class clsDxx
             ' files on the disk
 
             If (Track) Then
-                ReDim Preserve Directory(Cnt1 + 8)
                 ' Fill 8 arrays with Defaults to prevent NULL's
-                For CntEntries = 0 To 7
-                    Directory(Cnt1 + CntEntries) = New clsDirEntry
-                    Directory(Cnt1 + CntEntries).Clear()
-                Next
+                NewDirEntries(Cnt1)
             End If
 
             ' Continue the loop only when there is another
