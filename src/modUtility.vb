@@ -471,14 +471,15 @@ Partial Module modUtility
         wProject.Close()
         Project.ProjectFile = FName
         ' The text and PRG files go where LoadProject reads them from.
+        Dim TxtFile As String = NormalizeSeparator(WorkDir & "\" & Project.txtName)
         If EditInfo.IsLabel Then
-            SaveTxtFile(NormalizeSeparator(WorkDir & "\" & Project.txtName))
+            SaveTxtFile(TxtFile)
         Else
             ' In number mode, labels are generated only for the text file. The source is then
             ' restored and IsLabel is reset, so the editor stays in number mode.
             EditBackupSource()
             GenerateLabels()
-            SaveTxtFile(NormalizeSeparator(WorkDir & "\" & Project.txtName))
+            SaveTxtFile(TxtFile)
             EditInfo.IsLabel = False
             EditRestoreSource()
         End If
