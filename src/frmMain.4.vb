@@ -1,6 +1,11 @@
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
+    ' The listing takes every typed letter in frmMain_KeyDown: a menu mnemonic needs Alt, as on Windows.
+    Protected Overrides Function ProcessMnemonic(ByVal charCode As Char) As Boolean
+        Return (Control.ModifierKeys And Keys.Alt) = Keys.Alt AndAlso MyBase.ProcessMnemonic(charCode)
+    End Function
+
     Private Sub frmMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Dim LineNr As Integer
 

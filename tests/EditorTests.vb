@@ -195,4 +195,15 @@ Public Class EditorTests
         Assert.Contains(CStr(Chr(&H99)), modUtility.TokenizeLine("print 1", False, Indent))
     End Sub
 
+    <Fact>
+    Public Sub PlainLettersOpenNoMenu()
+        Editor.Run(Sub()
+                       For Each c As Char In "ef"
+                           Editor.Main.PreProcessMessage(Message.Create(Editor.Main.Handle, &H102, New IntPtr(AscW(c)), IntPtr.Zero))
+                           Application.DoEvents()
+                           Assert.False(Editor.Main.FileToolStripMenuItem.DropDown.Visible Or Editor.Main.EditToolStripMenuItem.DropDown.Visible, c)
+                       Next
+                   End Sub)
+    End Sub
+
 End Class
