@@ -689,6 +689,8 @@ Partial Module modUtility
                 sTest = ""
                 lString = False
                 Do While act_Pos < aCode.Length
+                    ' A "(" only ends a run: a name right after it starts a new one.
+                    If sTest.EndsWith("(") Then sTest = ""
                     If sChars.IndexOf(aCode.Substring(act_Pos, 1)) < 0 Then
                         ' sTest holds the run of name characters since the last other character,
                         ' so XAB never equals AB.

@@ -144,8 +144,10 @@ Partial Module modUtility
                                 End If
                                 If Not lIsVar Then
                                     ' ... the full variable name was found:
-                                    ' Search over spaces for opening bracket
-                                    iNr = iFrom + 1
+                                    ' Search over spaces for opening bracket, from the
+                                    ' character that ended the name, or after a "$" or "%".
+                                    iNr = iFrom
+                                    If sToken = "$" Or sToken = "%" Then iNr += 1
                                     ' Spaces between the name and "(" are skipped, so "A (1)" is
                                     ' recorded as "A()". iNr is only scratch here.
                                     Do While iNr < sLine.Length
@@ -196,6 +198,8 @@ Partial Module modUtility
                     End If
                     iFrom += 1
                 Loop
+                ' A name that runs to the line's end has no character after it to end it.
+                If lIsVar Then AddRef(sVarName, iStart, lFirst)
             End If
 
         Next iLine

@@ -147,12 +147,16 @@ Public Class EditorTests
         Dim Folder As String = Path.Combine(Path.GetTempPath(), "basedit-project")
         If Directory.Exists(Folder) Then Directory.Delete(Folder, True)
         Directory.CreateDirectory(Folder)
-        Dim Lines() As String = Nothing
+        Dim Lines() As String = Nothing, Prg() As String = Nothing
         Editor.Run(Sub()
                        modUtility.WorkDir = Folder
-                       Editor.Dialog = Sub(f) CType(f, dlgProject).OK_Button.PerformClick()
+                       Editor.Dialog = Sub(f)
+                                           CType(f, dlgProject).chkShorten.Checked = True
+                                           CType(f, dlgProject).chkExtended.Checked = True
+                                           CType(f, dlgProject).OK_Button.PerformClick()
+                                       End Sub
                        Editor.CallMain("NewProjectToolStripMenuItem_Click", Nothing, EventArgs.Empty)
-                       Editor.Listing("10 PRINT 1")
+                       Editor.Listing("COUNT=0", "COUNTER=100", "DIM BUCKET(9)", "WHILE COUNT<3", "  BUCKET(COUNT)=(COUNTER+1)*2", "  COUNT=COUNT+1", "WEND", "PRINT BUCKET(2)", "END")
                        modUtility.WorkDir = Path.GetTempPath()
                        Editor.CallMain("SaveProjectToolStripMenuItem_Click", Nothing, EventArgs.Empty)
                        Editor.CallMain("CloseToolStripMenuItem_Click", Nothing, EventArgs.Empty)
@@ -163,8 +167,11 @@ Public Class EditorTests
                        Editor.CallMain("OpenProjectToolStripMenuItem_Click", Nothing, EventArgs.Empty)
                        Lines = Editor.Text()
                        Editor.CallMain("CloseToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+                       Editor.CallMain("LoadAnyFile", Path.Combine(Folder, "New.prg"), False, False)
+                       Prg = Editor.Text()
                    End Sub)
-        Assert.Contains(Lines, Function(l) l.Contains("PRINT"))
+        Assert.Contains(Lines, Function(l) l.Contains("PRINT BUCKET(2)"))
+        Assert.Equal({"10 CU=0:CO=100:DIMBU(9)", "20 IFNOT(CU<3)THEN40", "30 BU(CU)=(CO+1)*2:CU=CU+1:GOTO20", "40 PRINTBU(2):END"}, Prg)
     End Sub
 
     <Fact>

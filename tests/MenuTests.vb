@@ -55,12 +55,14 @@ Public Class MenuTests
     <Fact>
     Public Sub CrossReferenceListsJumpsAndVariables()
         Editor.Run(Sub()
-                       Editor.Listing("10 A=1", "20 GOTO 10")
+                       Editor.Listing("10 X=1:DIM BK(5):BK(1)=2", "20 BK=3:GOTO 10:PRINT X", "30 PRINT Y")
                        Click("CrossReferenceListToolStripMenuItem_Click")
                        Dim XRef As frmXRef = BasEdit.My.MyProject.Forms.frmXRef
+                       Dim Listed = Function(Tree As TreeView) Tree.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text & ": " & String.Join(" ", n.Nodes.Cast(Of TreeNode).Select(Function(c) c.Text))).ToArray()
                        Assert.True(XRef.Visible)
                        Assert.Contains("10", XRef.tvJumps.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
-                       Assert.Contains("A", XRef.tvVars1.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+                       Assert.Equal({"BK: 20=", "X: 10= 20", "Y: 30"}, Listed(XRef.tvVars1))
+                       Assert.Equal({"BK(): 10 10="}, Listed(XRef.tvVars4))
                        XRef.Close()
                    End Sub)
     End Sub
