@@ -182,8 +182,8 @@ Public Class clsBAM
             InfoData(0) = DirTrack
             InfoData(1) = DirSector
             InfoData(2) = Asc(DOSVersionType)
-            ' InitBAM always sets DoubleSided to True for D81 and never reads this byte back.
-            InfoData(3) = IIf(DoubleSided, &H80, 0)
+            ' The D81 header keeps byte 3 at zero; the double-sided flag belongs to the D71 BAM.
+            InfoData(3) = 0
             ' DiskID and DOSVersion need at least 2 characters and Filler at least 1, or Substring
             ' and Asc throw.
             InfoData(22) = Asc(DiskID.Substring(0, 1))

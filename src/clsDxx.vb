@@ -539,8 +539,9 @@ Public Class clsDxx
         Dim Res As Integer = -1
         Dim Cnt1 As Integer
 
+        ' Deleted entries keep their names, so they are passed over.
         For Cnt1 = 0 To DirEntries - 1
-            If Directory(Cnt1).FileName = FName Then
+            If Not Directory(Cnt1).FileScratched AndAlso Directory(Cnt1).FileName = FName Then
                 Res = Cnt1
                 Exit For
             End If
@@ -558,7 +559,8 @@ Public Class clsDxx
         Dim NextTrack, NextSector As Byte
         Dim x As Integer
 
-        ReDim Data(0)
+        ' Empty, as CopyToHost and the loaders expect for a name that is not on the disk.
+        ReDim Data(-1)
 
         IndexC64 = FindFile(FName)
 
@@ -1040,7 +1042,9 @@ Public Class clsDxx
                         If (ShowMessages) Then
                             MsgBox("Disk full!", MsgBoxStyle.Information)
                         End If
-                        SaveFile = False
+                        ' Nothing is written: the new entry is given up again.
+                        Directory(FileIndex).FileScratched = True
+                        Return False
                     End If
 
                     NeedToAllocate = True

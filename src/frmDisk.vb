@@ -140,7 +140,9 @@ Public Class frmDisk
             End If
             E.Dispose()
         Else
+            ' Closed as cancelled, or the repaint after the message would show it again.
             MsgBox("No disk image attached!")
+            Cancel()
         End If
     End Sub
 
@@ -182,12 +184,12 @@ Public Class frmDisk
         ScrollLines = 1
         WheelDelta = CInt(-e.Delta * ScrollLines / 120)
         If WheelDelta <> 0 Then
-            ' A wheel step is kept only while OffY + MaxY stays below MaxEntry. Otherwise OffY is
-            ' restored.
+            ' A wheel step is kept only while OffY + MaxY stays within MaxEntry, so the last page
+            ' ends on the last entry. Otherwise OffY is restored.
             OffY = OffY + WheelDelta
 
             'Haben wir überhaupt mehr als eine Seite
-            If (OffY + MaxY) < MaxEntry Then
+            If (OffY + MaxY) <= MaxEntry Then
                 If OffY >= MaxEntry Then OffY = MaxEntry - 1
                 If OffY < 0 Then OffY = 0
                 dy = OffY - OldOffY
@@ -383,12 +385,9 @@ Public Class frmDisk
                         FName = FName.Substring(1)
                         AktPos = 0
                     Else
-                        ' Padding keeps Substring(AktPos) in range. Trim then drops the padding,
-                        ' and with it any leading or trailing spaces of the name. Example: "AB"
-                        ' with AktPos 2 gives "A".
-                        FName = FName.PadRight(AktPos + 1)
+                        ' Substring(AktPos) is empty when the cursor is at the end. Example: "AB"
+                        ' with AktPos 2 gives "A". Spaces of the name stay.
                         FName = FName.Substring(0, AktPos - 1) & FName.Substring(AktPos)
-                        FName = FName.Trim
                         AktPos = AktPos - 1
                     End If
                     If AktY <> -1 Then
@@ -457,6 +456,9 @@ Public Class frmDisk
                 ' loads its name into FName for Ok to match.
                 ShowDir()
                 Ok()
+            Else
+                ' Below the last entry, as in a single click, the old selection stays.
+                AktY = OldY
             End If
         End If
     End Sub

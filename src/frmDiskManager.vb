@@ -242,7 +242,9 @@ Partial Public Class frmDiskManager
             myGraphics.Dispose()
 
         Else
+            ' Closed, or the repaint after the message would show it again.
             MsgBox("No disk image attached!")
+            Me.Close()
 
         End If
 
@@ -297,10 +299,9 @@ Partial Public Class frmDiskManager
             OldOffset = OffY1
             If ScrollLines <> 0 Then
                 OffY1 = OffY1 + ScrollLines
-                ' The disk pane only scrolls while the window ends before the last entry; the host
-                ' pane below also allows ending exactly on it. A rejected step restores the old
-                ' offset.
-                If OffY1 + MaxY < Me.MaxEntry Then
+                ' Both panes scroll while the window ends on or before the last entry. A rejected
+                ' step restores the old offset.
+                If OffY1 + MaxY <= Me.MaxEntry Then
                     If OffY1 >= MaxEntry Then OffY1 = MaxEntry - 1
                     If OffY1 < 0 Then OffY1 = 0
                     Moved = OffY1 - OldOffset
@@ -608,13 +609,9 @@ Partial Public Class frmDiskManager
                         FName = FName.Substring(1)
                         AktPos = 0
                     Else
-                        ' Padding to AktPos+1 keeps Substring(AktPos) valid when the cursor is at
-                        ' the end. Trim then removes that pad, and also any leading or trailing
-                        ' spaces in the name. For "ABC" with AktPos 3: "ABC " becomes "AB " and
-                        ' then "AB".
-                        FName = FName.PadRight(AktPos + 1)
+                        ' Substring(AktPos) is empty when the cursor is at the end, so "ABC" with
+                        ' AktPos 3 gives "AB". Spaces of the name stay.
                         FName = FName.Substring(0, AktPos - 1) & FName.Substring(AktPos)
-                        FName = FName.Trim
                         AktPos = AktPos - 1
                     End If
 
@@ -659,6 +656,9 @@ Partial Public Class frmDiskManager
                     ' AktDir, so the same folder is just read again.
                     If FolderBrowserDialog1.SelectedPath <> "" Then
                         AktDir = FolderBrowserDialog1.SelectedPath
+                        ' The new folder's list starts at its top, with no file selected.
+                        OffY2 = 0
+                        AktY2 = -1
                         lDirty = True
                     End If
 
@@ -736,6 +736,8 @@ Partial Public Class frmDiskManager
 
                     '(A)DD
                     ' HostName is the name as shown; the file is the one on that row of the host pane.
+                    ' With no host file selected there is nothing to add.
+                    If AktY2 < 2 Then Exit Select
                     If Not DiskImage.CopyToDisk(HostName, files.Item(AktY2 - 2)) Then
                         MsgBox("Error while copying to diskimage!", MsgBoxStyle.Information)
                     End If

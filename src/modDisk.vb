@@ -12,15 +12,15 @@ Module modDisk
     Public DiskSelType As Byte
 
     Public Function OpenDisk(ByVal FName As String) As Boolean
-        ' A fresh clsDxx replaces any earlier image; ImageFile and DiskOpen are set only on
-        ' success.
+        ' A fresh clsDxx replaces any earlier image; ImageFile is set only on success, and
+        ' DiskOpen tells whether the new image opened.
         DiskImage = New clsDxx
         DiskImage.ShowMessages = True
         Dim rv As Boolean = DiskImage.OpenDxx(FName)
         If rv = True Then
             ImageFile = FName
-            DiskOpen = True
         End If
+        DiskOpen = rv
         Return rv
     End Function
 

@@ -56,6 +56,95 @@ Public Class DiskTests
     End Sub
 
     <Fact>
+    Public Sub DeletedEntriesAndMissingNamesGiveNoFile()
+        NewImage(".d64")
+        Assert.True(modDisk.DiskImage.SaveFile("OLD", Program(300), 2))
+        Assert.True(modDisk.DiskImage.SaveFile("NEW", Program(10), 2))
+        Assert.True(modDisk.DiskImage.DelFile("OLD"))
+        modDisk.DiskImage.ChangeName(1, "OLD")
+        Assert.Equal(Program(10).Take(10), modDisk.DiskImage.GetFile("OLD"))
+        Dim Host As String = Path.Combine(Path.GetTempPath(), "basedit-missing.prg")
+        File.Delete(Host)
+        Assert.False(modDisk.DiskImage.CopyToHost("GONE", Host))
+        Assert.False(File.Exists(Host))
+    End Sub
+
+    <Fact>
+    Public Sub TheWheelScrollsTheDirectoryToItsLastEntry()
+        Dim Name As String = NewImage(".d64")
+        For i As Integer = 1 To 33
+            Assert.True(modDisk.DiskImage.SaveFile("P" & i, Program(3), 2))
+        Next
+        Dim Offset As Integer = -1
+        Editor.Run(Sub()
+                       modDisk.OpenDisk(Name)
+                       modDisk.DiskSelFile = ""
+                       Editor.Dialog = Sub(f)
+                                           f.Refresh()
+                                           For Each Notch In {1, 2}
+                                               GetType(Control).GetMethod("OnMouseWheel", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {New MouseEventArgs(MouseButtons.None, 0, 10, 100, -120)})
+                                           Next
+                                           Offset = CInt(GetType(frmDisk).GetField("OffY", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+                                           f.DialogResult = DialogResult.Cancel
+                                       End Sub
+                       Editor.CallMain("LoadFromDiskToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+                       modDisk.DiskOpen = False
+                   End Sub)
+        Assert.Equal(1, Offset)
+    End Sub
+
+    <Fact>
+    Public Sub ChangingTheHostFolderStartsItsListAfresh()
+        Dim Name As String = NewImage(".d64")
+        Dim Many As String = Path.Combine(Path.GetTempPath(), "basedit-many"), One As String = Path.Combine(Path.GetTempPath(), "basedit-one")
+        For Each Folder In {Many, One}
+            If Directory.Exists(Folder) Then Directory.Delete(Folder, True)
+            Directory.CreateDirectory(Folder)
+        Next
+        For i As Integer = 1 To 5
+            File.WriteAllBytes(Path.Combine(Many, "f" & i & ".prg"), {1, 8, 0})
+        Next
+        File.WriteAllBytes(Path.Combine(One, "only.prg"), {1, 8, 0})
+        Dim Row As Integer = 0, Before As String = Environment.CurrentDirectory
+        Editor.Run(Sub()
+                       modDisk.OpenDisk(Name)
+                       Environment.CurrentDirectory = Many
+                       Dim Manager As frmDiskManager = BasEdit.My.MyProject.Forms.frmDiskManager
+                       Editor.Dialog = Sub(f)
+                                           If f IsNot Manager Then
+                                               Manager.FolderBrowserDialog1.SelectedPath = One
+                                               f.DialogResult = DialogResult.OK
+                                           ElseIf Row = 0 Then
+                                               Row = 1
+                                               f.Refresh()
+                                               GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {New MouseEventArgs(MouseButtons.Left, 1, 600, 6 * 16 + 4, 0)})
+                                               ' F10 opens the folder dialog, which the next ticks answer.
+                                               f.BeginInvoke(Sub()
+                                                                 GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {New KeyEventArgs(Keys.F10)})
+                                                                 Row = CInt(GetType(frmDiskManager).GetField("AktY2", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+                                                                 f.DialogResult = DialogResult.Cancel
+                                                             End Sub)
+                                           End If
+                                       End Sub
+                       Editor.CallMain("DirectoryToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+                       Environment.CurrentDirectory = Before
+                       modDisk.DiskOpen = False
+                   End Sub)
+        Assert.Equal(-1, Row)
+    End Sub
+
+    <Fact>
+    Public Sub OpeningABrokenImageLeavesNoImageOpen()
+        Dim Good As String = NewImage(".d64"), Broken As String = Path.Combine(Path.GetTempPath(), "basedit-broken.d64")
+        File.WriteAllBytes(Broken, {1, 2, 3})
+        Editor.Run(Sub()
+                       Assert.True(modDisk.OpenDisk(Good))
+                       Assert.False(modDisk.OpenDisk(Broken))
+                   End Sub)
+        Assert.False(modDisk.DiskOpen)
+    End Sub
+
+    <Fact>
     Public Sub MovingEntriesKeepsTheDirectoryChain()
         Dim Name As String = NewImage(".d64")
         For i As Integer = 0 To 8
