@@ -137,6 +137,7 @@ Partial Module modUtility
                     If p < 0 Then
                         p = Increment
                         i = Syntax.Length
+                        bNextPar = False
                     End If
                 End If
             Loop

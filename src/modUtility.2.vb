@@ -92,6 +92,8 @@ Partial Module modUtility
                     myGraphics.Dispose()
                 Next Row
             Next Col1
+            myBrush.Dispose()
+            myBrush2.Dispose()
         Next Col
 
     End Sub
@@ -217,6 +219,8 @@ Partial Module modUtility
         InString = False
         While x < Org.Length
             cNr = Org.Substring(x, 1)
+            ' A string left open ends with its line.
+            If cNr = vbLf Then InString = False
             If cNr = """" Then
                 ' A quote directly after "{" is part of a token name and does not toggle string
                 ' mode.
@@ -227,7 +231,7 @@ Partial Module modUtility
             If cNr = "{" Then
                 Name = cNr
                 InPetCat = True
-            ElseIf cNr = "}" Then
+            ElseIf cNr = "}" And InPetCat Then
                 Name = Name + cNr
                 Result = Result + CheckPetCat(Name)
                 InPetCat = False
@@ -849,9 +853,9 @@ Partial Module modUtility
                 Start = EditInfo.BlockEndX
                 Ende = EditInfo.BlockStartX
             End If
-            ' Nothing is removed when the block starts at column 0. For example, with "HELLO",
-            ' Start 1 and Ende 2 give "HLO".
-            If EditLines(y).Line.Substring(0, Start) <> "" And Start > 0 Then
+            ' A block from column 0 leaves an empty prefix. For example, with "HELLO", Start 1 and
+            ' Ende 2 give "HLO".
+            If Start >= 0 Then
                 TrimLine = EditLines(y).Line.Substring(0, Start)
                 If Ende >= EditLines(y).Line.Length Then
                     NewLine = ""

@@ -64,8 +64,11 @@ Partial Module modUtility
         Return t
     End Function
 
+    ''' <summary>
+    ''' Token is a number as CheckToken gives it: table slot * 256 + byte.
+    ''' </summary>
     Public Function GetLineType(ByVal Token As Integer) As Integer
-        Return aToken(Token Mod 256, GetSwitch(Token, False)).LineType
+        Return aToken(Token Mod 256, Token >> 8).LineType
     End Function
 
     ''' <summary>
@@ -305,7 +308,7 @@ Partial Module modUtility
                             End If
                             If TokenNr Then
                                 'Kurz kann immer auch lang enthalten
-                                j = GetshTokenNr(aToken(TokenNr Mod 256, GetSwitch(TokenNr >> 8, False)).TokenName)
+                                j = GetshTokenNr(aToken(TokenNr Mod 256, TokenNr >> 8).TokenName)
                                 ' The match is dropped when the source goes on into a longer name
                                 ' that starts with it, so the buffer keeps growing. shToken is
                                 ' sorted, so all longer names sharing the prefix follow j directly
@@ -333,7 +336,7 @@ Partial Module modUtility
                             End If
                             If TokenNr Then
                                 If DoPretty Then
-                                    tokenIndent = aToken(TokenNr Mod 256, GetSwitch(TokenNr >> 8, False)).Indent
+                                    tokenIndent = aToken(TokenNr Mod 256, TokenNr >> 8).Indent
                                     ' NEXT after RESUME or DISPOSE closes no loop, so it changes
                                     ' no indent and is not remembered as the last token.
                                     If (lastTokenName = "RESUME" Or lastTokenName = "DISPOSE") And sBuff = "NEXT" Then
@@ -360,9 +363,10 @@ Partial Module modUtility
                                         If sBuff = "REM" Then k1 = ""
                                         If sBuff = "TO" Or sBuff = "THEN" Or sBuff = "ELSE" Or sBuff = "AND" Or sBuff = "OR" Or sBuff = "STEP" Then sTok = " " 'Leerzeichen vorher hinzufügen
                                         ' GOTO, GOSUB and RESTORE get a leading space only when
-                                        ' the output does not already end in a space or colon.
-                                        If (sBuff = "GOTO" Or sBuff = "GOSUB" Or sBuff = "RESTORE") And
-                                            Not (sResult.Substring(sResult.Length - 1, 1) = " ") And Not (sResult.Substring(sResult.Length - 1, 1) = ":") Then
+                                        ' the output is not empty and does not already end in a
+                                        ' space or colon.
+                                        If (sBuff = "GOTO" Or sBuff = "GOSUB" Or sBuff = "RESTORE") And sResult <> "" AndAlso
+                                            Not (sResult.Substring(sResult.Length - 1, 1) = " ") AndAlso Not (sResult.Substring(sResult.Length - 1, 1) = ":") Then
                                             sTok = " " 'Leerzeichen vorher hinzufügen
                                         End If
                                     End If
@@ -385,7 +389,7 @@ Partial Module modUtility
                                     End If
                                     ' Each token is followed by Additional filler bytes of value
                                     ' 255.
-                                    For j = 1 To aToken(TokenNr Mod 256, GetSwitch(TokenNr >> 8, False)).Additional
+                                    For j = 1 To aToken(TokenNr Mod 256, TokenNr >> 8).Additional
                                         sResult &= Chr(255)
                                     Next j
                                 End If
@@ -505,11 +509,16 @@ Partial Module modUtility
 
     ''' <summary>
     ''' Clears all 10 tables of 256 entries, so aToken must already be sized (255, 9). BasTokenName
-    ''' is cleared so the next description line sets it again.
+    ''' is cleared so the next description line sets it again. The prefix slots and HasSimpleRem
+    ''' are cleared here too, not in LoadToken, so that an #include keeps those of its includer.
     ''' </summary>
     Public Sub ClearTokens()
         Dim i As Integer, j As Integer
 
+        HasSimpleRem = False
+        For i = 0 To 9
+            aTokenSwitch(i) = 0
+        Next i
         MaxSwitch = 0
         For j = 0 To 9
             For i = 0 To 255
@@ -529,12 +538,6 @@ Partial Module modUtility
 
         Dim lToken As Integer, l As Integer, m As Integer, j As Integer, k As Integer
         Dim M1 As String, sTok As String, AbbToken As String, Syntax As String
-
-        ' Every call, nested #include ones too, clears the prefix slots and HasSimpleRem.
-        HasSimpleRem = False
-        For i As Integer = 0 To 9
-            aTokenSwitch(i) = 0
-        Next i
 
         If File.Exists(TokenFile) Then
             tdStream = New StreamReader(TokenFile)
@@ -582,8 +585,8 @@ Partial Module modUtility
                                 If LineNr >= 0 Then
                                     AbbToken = Zeile.Substring(0, LineNr).Trim
                                     ' The second field counts as the number when it starts with
-                                    ' "$" or is a single digit. Anything else is the abbreviation.
-                                    If AbbToken(0) Like "$" Or AbbToken Like "[0-9]" Then
+                                    ' "$" or a digit. Anything else is the abbreviation.
+                                    If AbbToken(0) Like "$" Or AbbToken(0) Like "[0-9]" Then
                                         AbbToken = ""
                                     Else
                                         Zeile = Zeile.Substring(LineNr + 1).Trim
@@ -603,6 +606,7 @@ Partial Module modUtility
                                     lToken = -1
                                     MsgBox("Error while reading TokenFile " & TokenFile & "!" & vbCrLf & _
                                             IncludeFile & " is no valid number!", vbCritical)
+                                    tdStream.Close()
                                     Return
                                 End Try
                                 '<Attributes>
@@ -637,11 +641,11 @@ Partial Module modUtility
                                             Else
                                                 LineNr = 0
                                             End If
-                                            ' A ";" in the last attribute starts a comment. It and
-                                            ' the character before it are cut.
+                                            ' A ";" in the last attribute starts a comment, which is
+                                            ' cut.
                                             LineNr = sTok.IndexOf(";", LineNr)
                                             If LineNr > 0 Then
-                                                sTok = sTok.Substring(0, LineNr - 1).Trim
+                                                sTok = sTok.Substring(0, LineNr).Trim
                                             End If
                                         End If
                                     Else

@@ -756,6 +756,13 @@ Partial Module modUtility
                                     If p < 0 Then
                                         ' Error in arguments syntax
                                         lStop = False
+                                    ElseIf lBrackets > 0 Then
+                                        ' Brackets opened before the call are closed here, as
+                                        ' after "f(".
+                                        Do
+                                            c = scGetChar(Buffer, p, ")")
+                                            If c > 0 Then p = c : lBrackets = lBrackets - 1
+                                        Loop While c >= 0 And lBrackets > 0
                                     End If
                                     lExpect = False
 
@@ -1004,8 +1011,8 @@ Partial Module modUtility
             Loop
         End If
 
-        ' If expr. is wrong, negative value (error point) is got
-        If lExpr And p > 0 Then
+        ' If expr. is wrong or a bracket is left open, negative value (error point) is got
+        If (lExpr Or lBrackets > 0) And p > 0 Then
             p = -p
         End If
 
@@ -1112,7 +1119,7 @@ Partial Module modUtility
                     If c < 0 Then
                         p = scGetString(Buffer, p, 0)
                         If p > 0 Then
-                            c = scGetComp(Buffer, p)
+                            p = scGetComp(Buffer, p)
                             If p > 0 Then
                                 p = scGetString(Buffer, p, 0)
                             End If

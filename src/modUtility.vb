@@ -426,7 +426,7 @@ Partial Module modUtility
                     aToken(&HD2, 0).TokenName = "do"
                     aToken(&HD2, 0).Additional = 0
                     aToken(&HD2, 0).LineType = 0
-                    aToken(&HD2, 0).Indent = -1
+                    aToken(&HD2, 0).Indent = 1
                     aToken(&HD2, 0).Syntax = ""
                     aToken(&HD3, 0).TokenName = "exit"
                     aToken(&HD3, 0).Additional = 0
@@ -441,7 +441,7 @@ Partial Module modUtility
                     aToken(&HD5, 0).TokenName = "continue"
                     aToken(&HD5, 0).Additional = 0
                     aToken(&HD5, 0).LineType = 0
-                    aToken(&HD5, 0).Indent = -1
+                    aToken(&HD5, 0).Indent = 0
                     aToken(&HD5, 0).Syntax = ""
                     ' A second sort is needed because the names of these slots have changed.
                     SortTokens()
@@ -549,8 +549,8 @@ Partial Module modUtility
                     Dim aData As String = s.Substring(l + 1).Trim()
                     ' This local aToken hides the module-level token array inside this method.
                     ' Every line's value goes through BasVal, including DESCRIPTION, where text
-                    ' gives 0. An empty value after "=" makes BasVal throw.
-                    Dim aToken As Integer = BasVal(aData)
+                    ' gives 0. An empty value after "=" gives 0 too.
+                    Dim aToken As Integer = If(aData = "", 0, BasVal(aData))
                     Select Case aPara.ToUpper()
                         Case "CASESENSITIVE"
                             PetCatCaseSensitive = (aToken <> 0)
@@ -583,6 +583,7 @@ Partial Module modUtility
                 End If
             End If
         Loop
+        rPetCat.Close()
     End Sub
 
 End Module
