@@ -16,8 +16,10 @@ Public Class dlgGetAddress
         End If
 
         If tmp.Length > 0 AndAlso tmp.Substring(0, 1) = "$" Then
-            ' Leading $ means hex, read by Val as &h.
+            ' Leading $ means hex, read by Val as &h. Val gives a value of up to 16 bits as a
+            ' signed one, so $8000 to $FFFF come back negative and are moved up by 65536.
             StartAddress = CInt(Val("&h" & tmp.Substring(1)))
+            If StartAddress < 0 Then StartAddress += 65536
         Else
             ' Val stops at the first unreadable character; empty text gives 0.
             StartAddress = CInt(Val(tmp))

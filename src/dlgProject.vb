@@ -15,10 +15,10 @@ Public Class dlgProject
         Project.DoShorten = chkShorten.Checked
         Project.UseExtended = chkExtended.Checked
         If IsNew Then
-            ' A new project's file name is taken as relative to WorkDir. After saving, it is
-            ' loaded again from the same path.
-            SaveProject(NormalizeSeparator(WorkDir & "\" & Project.ProjectFile))
-            LoadProject(NormalizeSeparator(WorkDir & "\" & Project.ProjectFile))
+            ' A new project's file name is taken as relative to WorkDir, unless it is a full path.
+            ' After saving, it is loaded again from the same path.
+            SaveProject(NormalizeSeparator(Combine(WorkDir, Project.ProjectFile)))
+            LoadProject(NormalizeSeparator(Combine(WorkDir, Project.ProjectFile)))
         Else
             ' An existing project's file is saved under ProjectFile exactly as it is stored.
             SaveProject(NormalizeSeparator(Project.ProjectFile))
@@ -46,10 +46,10 @@ Public Class dlgProject
         End Try
 
         help = SaveFileDialog1.FileName
-        ' A path inside WorkDir is stored relative to it, compared case-insensitively, and the
-        ' separator after the prefix is dropped. For example, WorkDir "C:\Work" and
+        ' A path inside WorkDir is stored relative to it, compared case-insensitively with WorkDir
+        ' and its separator, which is dropped. For example, WorkDir "C:\Work" and
         ' "C:\work\a.prg" give "a.prg". Paths elsewhere stay absolute.
-        If help.Length > WorkDir.Length AndAlso (help.Substring(0, WorkDir.Length).ToUpper = WorkDir.ToUpper) Then
+        If help.ToUpper.StartsWith(NormalizeSeparator(WorkDir & "\").ToUpper) Then
             help = help.Substring(WorkDir.Length + 1)
         End If
         txtPrgFile.Text = help
@@ -69,7 +69,7 @@ Public Class dlgProject
         End Try
 
         help = SaveFileDialog1.FileName
-        If help.Length > WorkDir.Length AndAlso (help.Substring(0, WorkDir.Length).ToUpper = WorkDir.ToUpper) Then
+        If help.ToUpper.StartsWith(NormalizeSeparator(WorkDir & "\").ToUpper) Then
             help = help.Substring(WorkDir.Length + 1)
         End If
         txtTXTFile.Text = help
@@ -206,7 +206,7 @@ Public Class dlgProject
         End Try
 
         help = SaveFileDialog1.FileName
-        If help.Length > WorkDir.Length AndAlso (help.Substring(0, WorkDir.Length).ToUpper = WorkDir.ToUpper) Then
+        If help.ToUpper.StartsWith(NormalizeSeparator(WorkDir & "\").ToUpper) Then
             help = help.Substring(WorkDir.Length + 1)
         End If
         txtProjectfile.Text = help

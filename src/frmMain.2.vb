@@ -50,8 +50,8 @@ Partial Public Class frmMain
             Dim FileISTxt As Boolean
             ' The search for ":" starts at index 3 so that a drive colon such as "C:\" is skipped.
             ' "C:\d\game.d64:PROG" splits into the image path "C:\d\game.d64" and the file name
-            ' "PROG". The argument must be at least 3 characters long, or IndexOf throws.
-            If cmd.IndexOf(":", 3) > 0 Then
+            ' "PROG". A shorter argument has no such colon.
+            If cmd.Length > 3 AndAlso cmd.IndexOf(":", 3) > 0 Then
                 D64Name = cmd.Substring(0, cmd.IndexOf(":", 3)).Trim
                 cmd = cmd.Substring(cmd.IndexOf(":", 3) + 1).Trim
             Else

@@ -208,7 +208,7 @@ Partial Public Class frmMain
             ' Lines are drawn off-screen and copied to the window in one call.
             myBitmap = New Bitmap(EditInfo.WinX, EditInfo.WinY)
             myGraphic = Graphics.FromImage(myBitmap)
-            myGraphic.FillRectangle(New SolidBrush(myConfig.shBackColors(0)), 0, 0, EditInfo.WinX, EditInfo.WinY)
+            myGraphic.Clear(myConfig.shBackColors(0))
             EditInfo.ShowAll = False
 
             ' The loop bound is inclusive and clamped so no row past MaxEditLine is read.
@@ -238,6 +238,7 @@ Partial Public Class frmMain
             myGraphic = Graphics.FromHwnd(Me.Handle)
             myGraphic.DrawImageUnscaled(myBitmap, 0, 0)
             myGraphic.Dispose()
+            myBitmap.Dispose()
             myWatch.Stop()
             ToolStripStatusLabel1.Text = myWatch.ElapsedMilliseconds.ToString & " ms"
             EditInfo.Changed = False
@@ -303,7 +304,7 @@ Partial Public Class frmMain
             EditInfo.ShowAll = True
         End If
         If EditLines(LineNr).Line.Length > myConfig.MaxLength Then
-            EditLines(LineNr).Line = EditLines(LineNr).Line.Substring(0, myConfig.MaxLength - 1)
+            EditLines(LineNr).Line = EditLines(LineNr).Line.Substring(0, myConfig.MaxLength)
         End If
         EditRight()
         EditInfo.Changed = True
@@ -381,7 +382,8 @@ Partial Public Class frmMain
         Static KeyState(0 To 256) As Byte
 
         If GetKeyboardState(KeyState) Then
-            Return KeyState(Key) <> 0
+            ' The high bit marks a key that is down; the low bit only toggles with each press.
+            Return (KeyState(Key) And &H80) <> 0
         End If
 
         Return False

@@ -45,9 +45,9 @@ Partial Public Class frmMain
         X = EditInfo.OffX + EditInfo.X
 
         EditNormalize()
-        ' BlockStart keeps the old screen column so that Shift+Home or Shift+End can select from
-        ' it to the edge of the line.
-        BlockStart = EditInfo.X
+        ' BlockStart keeps the old column so that Shift+Home or Shift+End can select from it to
+        ' the edge of the line. Blocks count columns and rows from the start of the listing.
+        BlockStart = X
 
         Select Case e.KeyCode
             Case Keys.Home
@@ -58,9 +58,9 @@ Partial Public Class frmMain
                     Shift = True
                     EditInfo.HasBlock = True
                     EditInfo.BlockStartX = EditInfo.X
-                    EditInfo.BlockStartY = EditInfo.Y
+                    EditInfo.BlockStartY = Y
                     EditInfo.BlockEndX = BlockStart
-                    EditInfo.BlockEndY = EditInfo.Y
+                    EditInfo.BlockEndY = Y
                 End If
                 If EditInfo.OffX > 0 Then
                     EditInfo.OffX = 0
@@ -76,9 +76,9 @@ Partial Public Class frmMain
                     Shift = True
                     EditInfo.HasBlock = True
                     EditInfo.BlockStartX = BlockStart
-                    EditInfo.BlockStartY = EditInfo.Y
-                    EditInfo.BlockEndX = EditInfo.X
-                    EditInfo.BlockEndY = EditInfo.Y
+                    EditInfo.BlockStartY = Y
+                    EditInfo.BlockEndX = EditInfo.X + EditInfo.OffX
+                    EditInfo.BlockEndY = Y
                 End If
                 If EditInfo.X >= EditInfo.MaxX Then
                     EditInfo.OffX += (EditInfo.X - EditInfo.MaxX + 1)
@@ -323,7 +323,7 @@ Partial Public Class frmMain
                             EditInfo.BlockStartY = EditInfo.Y + EditInfo.OffY
                             EditInfo.BlockEndY = EditInfo.Y + EditInfo.OffY
                         ElseIf EditInfo.BlockStartY = EditInfo.BlockEndY Then
-                            If EditInfo.X < EditInfo.BlockStartX Then
+                            If EditInfo.X + EditInfo.OffX < EditInfo.BlockStartX Then
                                 EditInfo.BlockStartX = EditInfo.X + EditInfo.OffX
                                 EditInfo.BlockStartY = EditInfo.Y + EditInfo.OffY
                             Else
@@ -358,7 +358,7 @@ Partial Public Class frmMain
                                 EditInfo.BlockStartY = EditInfo.Y + EditInfo.OffY
                                 EditInfo.BlockEndY = EditInfo.Y + EditInfo.OffY
                             ElseIf EditInfo.BlockStartY = EditInfo.BlockEndY Then
-                                If EditInfo.X > EditInfo.BlockEndX Then
+                                If EditInfo.X + EditInfo.OffX > EditInfo.BlockEndX Then
                                     EditInfo.BlockEndX = EditInfo.X + EditInfo.OffX
                                     EditInfo.BlockEndY = EditInfo.Y + EditInfo.OffY
                                 Else
@@ -412,8 +412,9 @@ Partial Public Class frmMain
                         EditInfo.Y = 0
                         EditInfo.ShowAll = True
                     Case 1290
-                        EditInfo.OffY = (MaxEditLine - EditInfo.MaxY) + 1
-                        EditInfo.Y = EditInfo.MaxY - 1
+                        ' A listing shorter than the window keeps OffY at 0, as Ctrl+End does.
+                        EditInfo.OffY = Math.Max(0, (MaxEditLine - EditInfo.MaxY) + 1)
+                        EditInfo.Y = Math.Min(EditInfo.MaxY, MaxEditLine + 1) - 1
                         EditInfo.ShowAll = True
                     Case 301
                         ShowHelp()

@@ -221,8 +221,7 @@ Partial Public Class frmMain
             ' Default name is the current file's base name with .txt, e.g. FName "game.prg" gives
             ' "game.txt". An empty FName gives ".txt".
             SaveFileDialog1.FileName = Path.GetFileNameWithoutExtension(modUtility.FileInfo.FName) + ".txt"
-            SaveFileDialog1.ShowDialog()
-            aktFile = SaveFileDialog1.FileName
+            If SaveFileDialog1.ShowDialog() = DialogResult.OK Then aktFile = SaveFileDialog1.FileName
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information)
             ' An exception from the dialog leaves aktFile empty, so nothing is saved.

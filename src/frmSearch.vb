@@ -141,12 +141,12 @@ Public Class frmSearch
     End Sub
 
     ''' <summary>
-    ''' Always appends at the end, whatever AktPos is. A code of 0 adds nothing and leaves the
-    ''' cursor alone.
+    ''' Puts the key in at the cursor, over the character there when insert mode is off. A code of
+    ''' 0 adds nothing and leaves the cursor alone.
     ''' </summary>
     Private Function AddKey(ByVal sOrg As String, ByVal AscKey As Integer) As String
         If AscKey > 0 Then
-            sOrg = sOrg & Chr(AscKey)
+            sOrg = sOrg.Substring(0, AktPos) & Chr(AscKey) & sOrg.Substring(Math.Min(sOrg.Length, AktPos + If(lInsert, 0, 1)))
             AktPos += 1
         End If
         Return sOrg
@@ -228,7 +228,7 @@ Public Class frmSearch
                 Case Keys.Left
                     If AktPos > 0 Then AktPos -= 1
                 Case Keys.Right
-                    If AktPos < s.Length - 1 Then AktPos += 1
+                    If AktPos < s.Length Then AktPos += 1
                 Case Keys.Home
                     AktPos = 0
                 Case Keys.End
@@ -247,8 +247,9 @@ Public Class frmSearch
                     ShowReplace()
                 End If
             End If
-        ElseIf (Not SearchOnly) And (Col = 1) And (Key = 9) Then
+        ElseIf (Not SearchOnly) And (Col = 1) And (e.KeyCode = Keys.Tab) Then
             lSearch = Not lSearch
+            AktPos = If(lSearch, sSearch, sReplace).Length
             ShowSearch()
             ShowReplace()
         Else
@@ -263,12 +264,9 @@ Public Class frmSearch
                     s = s.Substring(1)
                     AktPos = 0
                 Else
-                    ' Padding keeps Substring(AktPos) in range when the cursor is at the end. For
-                    ' "AB" with AktPos 2 it becomes "AB ", then "A" plus " ", which trims to "A".
-                    ' The Trim also drops any leading or trailing spaces in the field.
-                    s = s.PadRight(AktPos + 1)
+                    ' Substring(AktPos) is empty when the cursor is at the end, so "AB" with
+                    ' AktPos 2 gives "A". Spaces typed into the field stay.
                     s = s.Substring(0, AktPos - 1) & s.Substring(AktPos)
-                    s = s.Trim()
                     AktPos -= 1
                 End If
 

@@ -132,7 +132,7 @@ Partial Module modUtility
                 'innerhalb von Zeilen einfügen
                 EditCheckLine(nY)
                 If nx > EditLines(nY).Line.Length Then
-                    EditLines(nY).Line = EditLines(nY).Line.PadRight(nx + 1) & LineBuffer
+                    EditLines(nY).Line = EditLines(nY).Line.PadRight(nx) & LineBuffer
                 Else
                     ' A cursor exactly at the line end also arrives here, where Substring(nx) is
                     ' empty.
@@ -281,11 +281,12 @@ Partial Module modUtility
             If (nX > 0) Then
                 Dim i As Integer
                 Dim s As String = EditLines(EditInfo.Y + EditInfo.OffY).Line
-                ' A cursor past the line end starts from the last character.
+                ' A cursor past the line end starts from the last character; an empty line has
+                ' none, and the cursor goes to column 0.
                 If nX >= s.Length Then
                     nX = s.Length - 1
                 End If
-                x = s.Substring(nX, 1)
+                x = If(nX >= 0, s.Substring(nX, 1), "")
                 ' InStr reports an empty string as found at position 1, so the x <> "" test is
                 ' what stops this loop once it passes the line start.
                 While (InStr(" :()+-*/=<>", x) > 0 And x <> "")
@@ -382,7 +383,7 @@ Partial Module modUtility
         If EditInfo.HasBlock Then
             ' Both X ends at -1 mark whole lines, so only the row is tested.
             If EditInfo.BlockStartX = -1 And EditInfo.BlockEndX = -1 Then
-                If y >= EditInfo.BlockStartY And y <= EditInfo.BlockEndY Then Rslt = True
+                If y >= Math.Min(EditInfo.BlockStartY, EditInfo.BlockEndY) And y <= Math.Max(EditInfo.BlockStartY, EditInfo.BlockEndY) Then Rslt = True
             Else
                 ' Otherwise x and y are tested as a rectangle between start and end, with the
                 ' bounds swapped for a backward block.
@@ -420,7 +421,7 @@ Partial Module modUtility
         If pRem >= 0 Then
             l = pRem
         Else
-            l = Zeile.Length - 1
+            l = Zeile.Length
         End If
 
         i = 0

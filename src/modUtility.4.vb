@@ -575,43 +575,45 @@ Partial Module modUtility
 
 
         IFile = New StreamReader(FName)
-        Do While Not IFile.EndOfStream
-            TextLine = IFile.ReadLine
-            TextLine = Trim(TextLine)
-            ' Lines starting with an apostrophe are comments, and blank lines are skipped.
-            If Left(TextLine, 1) <> "'" And Len(TextLine) > 0 Then
-                ScanCode = Val(TextLine)
+        ' Using closes the file also when a bad line throws.
+        Using IFile
+            Do While Not IFile.EndOfStream
+                TextLine = IFile.ReadLine
+                TextLine = Trim(TextLine)
+                ' Lines starting with an apostrophe are comments, and blank lines are skipped.
+                If Left(TextLine, 1) <> "'" And Len(TextLine) > 0 Then
+                    ScanCode = Val(TextLine)
 
-                'Switch
-                Pos = InStr(TextLine, ",")
-                TextLine = Trim(Mid(TextLine, Pos + 1))
-                Switch = Val(TextLine)
+                    'Switch
+                    Pos = InStr(TextLine, ",")
+                    TextLine = Trim(Mid(TextLine, Pos + 1))
+                    Switch = Val(TextLine)
 
-                'KeyCode
-                Pos = InStr(TextLine, "=")
-                TextLine = Trim(Mid(TextLine, Pos + 1))
-                ' Mid(TextLine, 3) drops the opening quote and the character, so the "+" search
-                ' starts at the closing quote.
-                If Left(TextLine, 1) = Chr(34) Then
-                    KeyCode = Asc(Mid(TextLine, 2, 1))
-                    TextLine = Trim(Mid(TextLine, 3))
-                    Pos = InStr(TextLine, "+")
-                    If Pos > 0 Then
-                        KeyCode += Val(Mid(TextLine, Pos + 1))
-                    End If
-                Else
-                    Pos = InStr(TextLine, "+")
-                    If Pos > 0 Then
-                        KeyCode = Val(Left(TextLine, Pos - 1)) + Val(Mid(TextLine, Pos + 1))
+                    'KeyCode
+                    Pos = InStr(TextLine, "=")
+                    TextLine = Trim(Mid(TextLine, Pos + 1))
+                    ' Mid(TextLine, 3) drops the opening quote and the character, so the "+" search
+                    ' starts at the closing quote.
+                    If Left(TextLine, 1) = Chr(34) Then
+                        KeyCode = Asc(Mid(TextLine, 2, 1))
+                        TextLine = Trim(Mid(TextLine, 3))
+                        Pos = InStr(TextLine, "+")
+                        If Pos > 0 Then
+                            KeyCode += Val(Mid(TextLine, Pos + 1))
+                        End If
                     Else
-                        KeyCode = Val(TextLine)
+                        Pos = InStr(TextLine, "+")
+                        If Pos > 0 Then
+                            KeyCode = Val(Left(TextLine, Pos - 1)) + Val(Mid(TextLine, Pos + 1))
+                        Else
+                            KeyCode = Val(TextLine)
+                        End If
                     End If
+                    ' A scan code above 255 or a switch above 7 raises an index exception here.
+                    ScanToAscii(ScanCode, Switch) = KeyCode
                 End If
-                ' A scan code above 255 or a switch above 7 raises an index exception here.
-                ScanToAscii(ScanCode, Switch) = KeyCode
-            End If
-        Loop
-        IFile.Close()
+            Loop
+        End Using
     End Sub
 
     ''' <summary>

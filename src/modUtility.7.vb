@@ -61,7 +61,7 @@ Partial Module modUtility
 
                 If ActLine.Length >= 2 AndAlso _
                    ActLine.Substring(0, 2) = "IF" AndAlso _
-                   ActLine.Substring(ActLine.Length - 4) = "THEN" Then
+                   ActLine.EndsWith("THEN") Then
                     ' IF cond THEN becomes three lines: "IF cond THEN LBL_IFn", "GOTO LBL_IF2_n"
                     ' and "LBL_IFn:". A true condition skips the GOTO; a false one jumps to the
                     ' ELSE part or the end. If_Nr is never reset, so every IF gets distinct
@@ -598,7 +598,7 @@ Partial Module modUtility
         ' same separator, so empty lines survive the round trip.
         BackupSource = ""
         For I = 0 To MaxEditLine
-            If BackupSource.Length > 0 Then
+            If I > 0 Then
                 BackupSource = BackupSource & vbCrLf
             End If
             BackupSource = BackupSource & EditLines(I).Line

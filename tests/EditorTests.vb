@@ -166,12 +166,38 @@ Public Class EditorTests
                                        End Sub
                        Editor.CallMain("OpenProjectToolStripMenuItem_Click", Nothing, EventArgs.Empty)
                        Lines = Editor.Text()
+                       Editor.Listing("10 DO", "20 PRINT 1", "30 CONTINUE", "40 LOOP")
+                       Editor.CallMain("ConvertLineToLabelsToolStripMenuItem1_Click", Nothing, EventArgs.Empty)
+                       Assert.Equal({"  DO", "    PRINT 1", "    CONTINUE", "  LOOP"}, Editor.Text())
                        Editor.CallMain("CloseToolStripMenuItem_Click", Nothing, EventArgs.Empty)
                        Editor.CallMain("LoadAnyFile", Path.Combine(Folder, "New.prg"), False, False)
                        Prg = Editor.Text()
                    End Sub)
         Assert.Contains(Lines, Function(l) l.Contains("PRINT BUCKET(2)"))
         Assert.Equal({"10 CU=0:CO=100:DIMBU(9)", "20 IFNOT(CU<3)THEN40", "30 BU(CU)=(CO+1)*2:CU=CU+1:GOTO20", "40 PRINTBU(2):END"}, Prg)
+    End Sub
+
+    <Fact>
+    Public Sub NewProjectTakesAProjectFileOutsideTheWorkFolder()
+        Dim Far As String = Path.Combine(Path.GetTempPath(), "basedit-far")
+        Directory.CreateDirectory(Far)
+        File.Delete(Path.Combine(Far, "Far.cbe"))
+        Editor.Run(Sub()
+                       modUtility.WorkDir = Path.GetTempPath()
+                       Editor.Dialog = Sub(f)
+                                           CType(f, dlgProject).txtProject.Text = "Far"
+                                           CType(f, dlgProject).txtProjectfile.Text = Path.Combine(Far, "Far.cbe")
+                                           ' A failed save leaves the dialog open: it is closed, and the check below tells.
+                                           Try
+                                               CType(f, dlgProject).OK_Button.PerformClick()
+                                           Catch ex As Exception
+                                               f.DialogResult = DialogResult.Cancel
+                                           End Try
+                                       End Sub
+                       Editor.CallMain("NewProjectToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+                       Editor.CallMain("CloseToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+                   End Sub)
+        Assert.True(File.Exists(Path.Combine(Far, "Far.cbe")))
     End Sub
 
     <Fact>
@@ -200,6 +226,76 @@ Public Class EditorTests
                    End Sub)
         Dim Indent As Integer = 0
         Assert.Contains(CStr(Chr(&H99)), modUtility.TokenizeLine("print 1", False, Indent))
+    End Sub
+
+    <Fact>
+    Public Sub TypingAndPastingAtTheLineEndKeepTheText()
+        Dim Full As String = "10 REM " & New String("X"c, modUtility.myConfig.MaxLength - 7)
+        Editor.Run(Sub()
+                       Editor.Listing(Full)
+                       modUtility.EditInfo.Insert = False
+                       Editor.Press(Keys.End)
+                       Editor.CallMain("InsertChar", AscW("Y"))
+                       modUtility.EditInfo.Insert = True
+                       Assert.Equal(Full, modUtility.EditLines(0).Line)
+                       Editor.Listing("10 AB")
+                       Editor.Press(Keys.Right Or Keys.Shift)
+                       Editor.Press(Keys.Right Or Keys.Shift)
+                       Editor.Press(Keys.Delete Or Keys.Control)
+                       Editor.Press(Keys.End)
+                       Editor.Press(Keys.Right)
+                       Editor.Press(Keys.Right)
+                       Editor.Press(Keys.Insert Or Keys.Shift)
+                       Assert.Equal("10 AB  " & modUtility.LineBuffer, modUtility.EditLines(0).Line)
+                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CursorKeysKeepToTheListing()
+        Editor.Run(Sub()
+                       Editor.Listing("10 PRINT 1", "20 END")
+                       Editor.Press(Keys.PageDown Or Keys.Control)
+                       Assert.Equal({0, 1}, {modUtility.EditInfo.OffY, Editor.Row()})
+                       modUtility.EditInsertLine("", -1)
+                       Editor.Press(Keys.Down)
+                       Editor.Press(Keys.Right)
+                       Editor.Press(Keys.Right)
+                       Editor.Press(Keys.Left Or Keys.Control)
+                       Assert.Equal(0, modUtility.EditInfo.X)
+                       Editor.Listing(Enumerable.Range(1, modUtility.EditInfo.MaxY + 5).Select(Function(n) n & " PRINT").ToArray())
+                       Editor.Press(Keys.End Or Keys.Control)
+                       Editor.Press(Keys.Home Or Keys.Shift)
+                       Assert.Equal({Editor.Row(), Editor.Row()}, {modUtility.EditInfo.BlockStartY, modUtility.EditInfo.BlockEndY})
+                       Assert.True(modUtility.EditIsInBlock(1, Editor.Row()))
+                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SaveAsciiCancelledWritesNothing()
+        Dim Name As String = Path.GetFullPath("basedit-cancelled.txt")
+        File.Delete(Name)
+        Editor.Run(Sub()
+                       Editor.Listing("10 PRINT 1")
+                       modUtility.FileInfo.FName = Path.Combine(Path.GetTempPath(), "basedit-cancelled.prg")
+                       Editor.CallMain("SaveASCIIToolStripMenuItem1_Click", Nothing, EventArgs.Empty)
+                   End Sub)
+        Assert.False(File.Exists(Name))
+    End Sub
+
+    <Fact>
+    Public Sub SearchFieldKeepsTheSpacesTyped()
+        Dim Typed As String = Nothing
+        Editor.Run(Sub()
+                       modUtility.EditSearchStart()
+                       Dim Search As frmSearch = BasEdit.My.MyProject.Forms.frmSearch
+                       Dim KeyDown = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                       For Each Key In {Keys.A, Keys.B, Keys.Space, Keys.C, Keys.Back, Keys.D}
+                           KeyDown.Invoke(Search, {New KeyEventArgs(Key)})
+                       Next
+                       Typed = CStr(GetType(frmSearch).GetField("sSearch", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Search))
+                       Search.Close()
+                   End Sub)
+        Assert.Equal("AB D", Typed)
     End Sub
 
     <Fact>

@@ -43,6 +43,39 @@ Public Class MenuTests
     End Sub
 
     <Fact>
+    Public Sub ConvertToLabelsWithoutIndentKeepsAJumpAtTheLineStart()
+        Editor.Run(Sub()
+                       Dim Indent As Integer = modUtility.myConfig.Indent
+                       modUtility.myConfig.Indent = 0
+                       Editor.Listing("10 GOTO 10")
+                       Click("ConvertLineToLabelsToolStripMenuItem1_Click")
+                       modUtility.myConfig.Indent = Indent
+                   End Sub)
+        Assert.Empty(Editor.Messages)
+        Assert.Equal({"LBL10:", "GOTO LBL10"}, Editor.Text())
+    End Sub
+
+    <Fact>
+    Public Sub ImportBinaryAsDataTakesAHexAddressAbove8000()
+        Dim Bin As String = Path.Combine(Path.GetTempPath(), "basedit-data.bin")
+        File.WriteAllBytes(Bin, {1, 2, 3})
+        Editor.Run(Sub()
+                       Click("NewSourceToolStripMenuItem_Click")
+                       Editor.Dialog = Sub(f)
+                                           If TypeOf f Is dlgGetAddress Then
+                                               CType(f, dlgGetAddress).txtAddress2.Text = "$C000"
+                                               CType(f, dlgGetAddress).OK_Button.PerformClick()
+                                           Else
+                                               Editor.Main.OpenFileDialog1.FileName = Bin
+                                               f.DialogResult = DialogResult.OK
+                                           End If
+                                       End Sub
+                       Click("ImportBinaryAsDATAToolStripMenuItem_Click")
+                   End Sub)
+        Assert.Equal("10 FORI=49152TO49154:READA:POKEI,A:NEXT", Editor.Text()(0))
+    End Sub
+
+    <Fact>
     Public Sub CompactSourceCrunchesTheLinesAndStaysInNumberMode()
         Editor.Run(Sub()
                        Editor.Listing("10 A=1", "20 B=2", "30 GOTO 10")
