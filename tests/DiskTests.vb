@@ -82,9 +82,9 @@ Public Class DiskTests
                        Editor.Dialog = Sub(f)
                                            f.Refresh()
                                            For Each Notch In {1, 2}
-                                               GetType(Control).GetMethod("OnMouseWheel", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {New MouseEventArgs(MouseButtons.None, 0, 10, 100, -120)})
+                                               Editor.Raise(f, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 10, 100, -120))
                                            Next
-                                           Offset = CInt(GetType(frmDisk).GetField("OffY", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+                                           Offset = CInt(Editor.Field("OffY", f))
                                            f.DialogResult = DialogResult.Cancel
                                        End Sub
                        Editor.CallMain("LoadFromDiskToolStripMenuItem_Click", Nothing, EventArgs.Empty)
@@ -117,11 +117,11 @@ Public Class DiskTests
                                            ElseIf Row = 0 Then
                                                Row = 1
                                                f.Refresh()
-                                               GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {New MouseEventArgs(MouseButtons.Left, 1, 600, 6 * 16 + 4, 0)})
+                                               Editor.Raise(f, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 600, 6 * 16 + 4, 0))
                                                ' F10 opens the folder dialog, which the next ticks answer.
                                                f.BeginInvoke(Sub()
-                                                                 GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {New KeyEventArgs(Keys.F10)})
-                                                                 Row = CInt(GetType(frmDiskManager).GetField("AktY2", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+                                                                 Editor.Press(Keys.F10, f)
+                                                                 Row = CInt(Editor.Field("AktY2", f))
                                                                  f.DialogResult = DialogResult.Cancel
                                                              End Sub)
                                            End If

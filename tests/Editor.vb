@@ -53,9 +53,14 @@ Friend Module Editor
         End Get
     End Property
 
-    ''' <summary>A key press as Windows Forms hands it to the main form.</summary>
-    Public Sub Press(ByVal Key As Keys)
-        GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main, {New KeyEventArgs(Key)})
+    ''' <summary>An event as Windows Forms raises it on a form, such as "OnKeyDown" or "OnMouseWheel".</summary>
+    Public Sub Raise(ByVal Target As Control, ByVal Name As String, ByVal Args As EventArgs)
+        GetType(Control).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Target, {Args})
+    End Sub
+
+    ''' <summary>A key press as Windows Forms hands it to the main form, or to another form.</summary>
+    Public Sub Press(ByVal Key As Keys, Optional ByVal Target As Control = Nothing)
+        Raise(If(Target, Main), "OnKeyDown", New KeyEventArgs(Key))
     End Sub
 
     ''' <summary>A double click on the character cell of the listing at column x, row y.</summary>
@@ -63,7 +68,7 @@ Friend Module Editor
         Dim Size As Integer = modUtility.EditInfo.FontSize
         Dim Where As New MouseEventArgs(MouseButtons.Left, 2, x * Size + 1, Field("MinY") + y * Size + 1, 0)
         For Each Name In {"OnMouseClick", "OnMouseDoubleClick"}
-            GetType(Control).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main, {Where})
+            Raise(Main, Name, Where)
         Next
     End Sub
 
@@ -72,8 +77,10 @@ Friend Module Editor
         Return GetType(frmMain).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(Main, Args)
     End Function
 
-    Public Function Field(ByVal Name As String) As Object
-        Return GetType(frmMain).GetField(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Main)
+    ''' <summary>A private field of the main form, or of another form.</summary>
+    Public Function Field(ByVal Name As String, Optional ByVal Target As Object = Nothing) As Object
+        Target = If(Target, Main)
+        Return Target.GetType().GetField(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Target)
     End Function
 
     ''' <summary>Replaces the listing by the given lines, read as the program reads a text file.</summary>

@@ -288,11 +288,10 @@ Public Class EditorTests
         Editor.Run(Sub()
                        modUtility.EditSearchStart()
                        Dim Search As frmSearch = BasEdit.My.MyProject.Forms.frmSearch
-                       Dim KeyDown = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                        For Each Key In {Keys.A, Keys.B, Keys.Space, Keys.C, Keys.Back, Keys.D}
-                           KeyDown.Invoke(Search, {New KeyEventArgs(Key)})
+                           Editor.Press(Key, Search)
                        Next
-                       Typed = CStr(GetType(frmSearch).GetField("sSearch", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Search))
+                       Typed = CStr(Editor.Field("sSearch", Search))
                        Search.Close()
                    End Sub)
         Assert.Equal("AB D", Typed)

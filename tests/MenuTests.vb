@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 Public Class MenuTests
 
     Private Shared Sub Click(ByVal Handler As String)
@@ -140,11 +138,10 @@ Public Class MenuTests
         Editor.Run(Sub()
                        Editor.Listing("10 PRINT 1", "20 GOTO 10")
                        Dim Size As Integer = modUtility.EditInfo.FontSize
-                       Dim Move = GetType(Control).GetMethod("OnMouseMove", BindingFlags.NonPublic Or BindingFlags.Instance)
-                       Move.Invoke(Editor.Main, {New MouseEventArgs(MouseButtons.None, 0, 4 * Size + 1, Editor.Field("MinY") + Size + 1, 0)})
+                       Editor.Raise(Editor.Main, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 4 * Size + 1, Editor.Field("MinY") + Size + 1, 0))
                        Editor.CallMain("ContextMenuStrip1_Opening", Nothing, Menu)
                        Assert.False(Editor.Main.JumpToToolStripMenuItem.Enabled)
-                       Move.Invoke(Editor.Main, {New MouseEventArgs(MouseButtons.None, 0, 8 * Size + 1, Editor.Field("MinY") + Size + 1, 0)})
+                       Editor.Raise(Editor.Main, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 8 * Size + 1, Editor.Field("MinY") + Size + 1, 0))
                        Editor.CallMain("ContextMenuStrip1_Opening", Nothing, Menu)
                        Assert.True(Editor.Main.JumpToToolStripMenuItem.Enabled)
                        Click("JumpToToolStripMenuItem_Click")
