@@ -1,6 +1,84 @@
 Imports System.IO
 
 Partial Module modUtility
+
+    Public Structure ConfigType
+
+        Dim Chargen As String
+        Dim PopupChar As Boolean
+        Dim SuperExpander As Boolean
+        Dim StartAdr As Integer
+        Dim StartAdrInfo As Integer
+        Dim MaxLength As Integer
+        Dim KeepSpaces As Boolean
+        Dim TimerResolution As Integer
+        Dim BlinkCounter As Integer
+        Dim shForeColors() As System.Drawing.Color
+        Dim shBackColors() As System.Drawing.Color
+        Dim TokenFile As String
+        Dim Indent As Integer
+        Dim Emu() As String
+        Dim EmuParams() As String
+        Dim PetCat As String
+        Dim KeyMap As String
+
+    End Structure
+
+    Structure FileInfoType
+
+        Dim FName As String
+        Dim StartPos As Integer
+        Dim Size As Integer
+        Dim OrgFile() As Byte
+
+    End Structure
+
+    Structure LabelType
+
+        Dim Name As String
+        Dim ZNr As Integer
+
+    End Structure
+
+    Structure PetCatType
+
+        Dim Name As String
+        Dim Token As Integer
+
+    End Structure
+
+    Structure ProjectType
+
+        Dim ProjectName As String
+        Dim ProjectFile As String
+        Dim txtName As String
+        Dim prgName As String
+        Dim TokenFile As String
+        Dim TokenizerFile As String
+        Dim DoShorten As Boolean
+        Dim UseExtended As Boolean
+
+    End Structure
+
+    Structure RefType
+
+        Dim Ref As String
+        Dim From As String
+
+    End Structure
+
+    Structure TokenType
+
+        Dim TokenName As String
+        Dim TokenAbbName As String
+        Dim Token As Integer
+        Dim Indent As Integer
+        Dim LineType As Integer
+        Dim Additional As Integer
+        Dim Syntax As String
+
+    End Structure
+
     Private Const MaxIncEdit As Integer = 100
 
     Public EditInfo As New clsEditInfo
