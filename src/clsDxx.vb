@@ -909,7 +909,7 @@ Public Class clsDxx
         Dim Size As Integer
         Dim Cnt As Integer
         Dim DirTrack, DirSector As Byte
-        Dim DirFound, NewEntry, NoDirSpace As Boolean
+        Dim NewEntry, NoDirSpace As Boolean
         Dim CntEntries As Integer
         Dim NextDirTrack, NextDirSector As Byte
         Dim NextTrack, NextSector As Byte
@@ -1183,7 +1183,6 @@ Public Class clsDxx
 
     Public Function GetNextFreeSector(ByVal FirstTrack As Byte, ByVal FirstSector As Byte, Optional ByVal SecSkip As Boolean = True) As Boolean
 
-        Dim CountSectors As Byte
         Dim FoundTrack As Boolean = False
         Dim SectorFinished As Boolean
         Dim Interleave As Byte
@@ -1211,10 +1210,10 @@ Public Class clsDxx
                     If Not SecSkip Then
                         SecSkip = True
                     Else
-                        Sector += CType(Interleave, Byte)
+                        Sector += Interleave
                     End If
                     If (Sector >= TrackTable(Track)) Then
-                        Sector -= CType(TrackTable(Track), Byte)
+                        Sector -= TrackTable(Track)
                         If (Sector = FirstSector) Then
                             FoundTrack = True
                         End If
@@ -1258,10 +1257,10 @@ Public Class clsDxx
             If Not (FoundTrack) Then
 
                 SectorFinished = False
-                Sector = Sector + CType(Interleave, Byte)
+                Sector = Sector + Interleave
 
                 If (Sector >= TrackTable(Track)) Then
-                    Sector -= CType(TrackTable(Track), Byte)
+                    Sector -= TrackTable(Track)
                     If (Sector = FirstSector) Then
                         FoundTrack = True
                     End If
@@ -1273,9 +1272,9 @@ Public Class clsDxx
                 Do While (Not SectorFinished And Not FoundTrack)
                     SectorFinished = CheckSector(Track, Sector)
                     If Not (SectorFinished) Then
-                        Sector += CType(1, Byte)
+                        Sector += 1
                         If (Sector >= TrackTable(Track)) Then
-                            Sector -= CType(TrackTable(Track), Byte)
+                            Sector -= TrackTable(Track)
                         End If
                         If (Sector = StartSector) Then
                             FoundTrack = True

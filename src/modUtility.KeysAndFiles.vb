@@ -987,7 +987,7 @@ Partial Module modUtility
                     EditInsertLine(Text, -1)
                     Text = ""
                 Else
-                    Text &= Chr(CInt(FileInfo.OrgFile(Pos)))
+                    Text &= Chr(FileInfo.OrgFile(Pos))
                 End If
                 Pos += 1
             Loop

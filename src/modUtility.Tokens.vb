@@ -77,7 +77,7 @@ Partial Module modUtility
     ''' </summary>
     Public Function CheckToken(ByVal sBuff As String) As Integer
         'Testet ob ein Token am Anfang des Strings steht
-        Dim i As Integer, n As Integer, j As Integer, l As Integer, MaxTokenLen As Integer, TokenNr As Integer, TokenAbbNr As Integer
+        Dim i As Integer, n As Integer, l As Integer, MaxTokenLen As Integer, TokenNr As Integer, TokenAbbNr As Integer
 
         sBuff = sBuff.ToLower
         MaxTokenLen = 0 : TokenNr = 0
@@ -416,8 +416,8 @@ Partial Module modUtility
         'Tokenisieren der Programmzeilen
 
         Dim Ok As Boolean = True, Indent As Integer, n As Integer, LastLine As Integer = -1, i As Integer
-        Dim ProgFile As String, Zeile As String, sZeile As String, sNummer As String, lTokenOk As Boolean
-        Dim l As Integer, j As Integer, k As Integer
+        Dim ProgFile As String, Zeile As String, sNummer As String
+        Dim j As Integer
 
         j = 0
         ' An image with no start address uses the configured default.
