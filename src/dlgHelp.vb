@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' Read-only help text; both buttons just close it, returning OK or Cancel.
 ''' </summary>

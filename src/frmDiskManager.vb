@@ -1,4 +1,3 @@
-Imports System
 Imports System.IO
 
 Partial Public Class frmDiskManager

@@ -1,14 +1,6 @@
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-#Region "Imports"
-
-#End Region
-
-#Region "Variables"
-
-#End Region
-
 #Region "private functions"
 
     Private Sub ShowOneLine(ByVal myGraphic As Graphics, ByVal Zeile As String, ByVal y As Integer, ByVal ShowSpace As Boolean)

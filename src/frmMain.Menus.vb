@@ -1,13 +1,7 @@
 Imports System.IO
-Imports BasEdit.modDisk
-Imports BasEdit.modUtility
 
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
-
-#Region "Fields"
-
-#End Region
 
 #Region "various Subs & Functions"
     Private Sub AttachDiskimageToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles AttachDiskimageToolStripMenuItem.Click

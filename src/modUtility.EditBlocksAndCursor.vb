@@ -1,16 +1,4 @@
-Imports System
-Imports System.Drawing.Printing
-Imports System.ComponentModel
-Imports System.Drawing
-
 Partial Module modUtility
-
-    '-----------Datentypen----------------------------
-
-#Region "Editor"
-
-#End Region
-
 
     ''' <summary>
     ''' Copies the current line, whole lines or a column range into LineBuffer; with CutFlag the

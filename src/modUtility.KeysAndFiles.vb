@@ -1,8 +1,5 @@
 Imports System.IO
 
-Imports BasEdit.modDisk
-Imports System.Text
-
 Partial Module modUtility
 
     ''' <summary>

@@ -1,11 +1,4 @@
 Partial Module modUtility
-#Region " Structures "
-
-    '=== Name/Number of labels
-
-    '=== Variables used for replacing labels by numbers and back ...
-
-#End Region
 
 #Region " Replace-Functions "
     '================================================================================================== 

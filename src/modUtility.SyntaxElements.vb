@@ -3,20 +3,6 @@ Option Explicit On
 
 Partial Module modUtility
     '-------------------------------------------------------------------------------
-    ' Vars
-    '-------------------------------------------------------------------------------
-    ' EM utility variables
-    '
-    '  lAssignOnly: TRUE if the next expected element must be assignable (LET's
-    '               synonym)
-    '  scLastCheck: last syntax element successfully checked
-    '  aToken: token elements and respective syntax strings
-
-    ' Syntax checker vars
-
-    ' Syntax checker output vars
-
-    '-------------------------------------------------------------------------------
     ' scGetNum
     '-------------------------------------------------------------------------------
     ' Scan for number until it finds any other char in the Buffer. If the skipped

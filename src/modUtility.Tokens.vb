@@ -1,21 +1,6 @@
-Imports System.Runtime.InteropServices
 Imports System.IO
-Imports System.Drawing.Printing
-
 
 Partial Module modUtility
-    '---------------------------------------------------------------------------
-
-    '----------------------------------------------------------------------------
-    '-- Token verarbeiten
-
-    '----------------------------------------------------------------------------
-
-    'Konfigdatei
-
-    '--------------------------------------------------------------------------------
-    'Functions
-    '--------------------------------------------------------------------------------
 
     Public Function GetToken(ByVal sBuff As String) As String
         'Testet ob ein Token am Anfang des Strings steht

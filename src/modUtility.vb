@@ -147,6 +147,10 @@ Partial Module modUtility
     Private KeywordLastkeyword As String
     Private KeywordLastLineType As Integer
     Private KeywordNextColon As Integer
+    ' Syntax checker
+    '  lAssignOnly: TRUE if the next expected element must be assignable (LET's
+    '               synonym)
+    '  scLastCheck: last syntax element successfully checked
     Private lAssignOnly As Boolean
     Private scLastCheck As String
 
