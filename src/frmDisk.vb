@@ -29,14 +29,15 @@ Public Class frmDisk
         For i = 0 To l - 1
             If i < s.Length Then
                 Cd = Asc(s.Substring(i, 1))
-                ' Code 160 is drawn with the padding code MaxY (32) instead of being converted.
+                ' Code 160 is drawn as a space (screen code 32), like the padding, instead of being
+                ' converted.
                 If Cd = 160 Then
-                    Cd = MaxY
+                    Cd = 32
                 Else
                     Cd = AsciiToCBM(Cd)
                 End If
             Else
-                Cd = MaxY
+                Cd = 32
             End If
             If Inv Then
                 ' Inverting flips the high bit. The cursor flips it again, so the cursor cell
@@ -206,9 +207,8 @@ Public Class frmDisk
         Dim OldY As Integer
 
         OldY = AktY
-        ' MaxY (32) also serves as a pixel bound here, equal to two header rows of 16 pixels. 34 *
-        ' 16 is the bottom of the list area.
-        If e.Y < (34 * 16) And e.Y >= (MaxY) Then
+        ' The list area lies below two header rows of 16 pixels; 34 * 16 is its bottom.
+        If e.Y < (34 * 16) And e.Y >= (2 * 16) Then
             AktY = (e.Y >> 4) + OffY
             If AktY <> OldY Then
                 ' Entry rows run from 2 to MaxEntry + 1. A click below the last entry restores the
@@ -449,7 +449,7 @@ Public Class frmDisk
         Dim OldY As Integer
 
         OldY = AktY
-        If e.Y < (34 * 16) And e.Y >= (MaxY) Then
+        If e.Y < (34 * 16) And e.Y >= (2 * 16) Then
             AktY = (e.Y >> 4) + OffY
             If AktY < (MaxEntry + 2) Then
                 ' ShowDir has to run before Ok, because drawing the newly selected row is what

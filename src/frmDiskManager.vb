@@ -32,14 +32,14 @@ Partial Public Class frmDiskManager
             If i < s.Length Then
                 c = Asc(s.Substring(i, 1))
                 ' Code 160 and the padding past the end of the string are both drawn as cell 32,
-                ' the same value as MaxY.
+                ' a space.
                 If c = 160 Then
-                    c = MaxY
+                    c = 32
                 Else
                     c = AsciiToCBM(c)
                 End If
             Else
-                c = MaxY
+                c = 32
             End If
 
             ' XOR 128 picks the reverse glyph. The cursor XORs again, so the cursor cell inside an
@@ -342,7 +342,7 @@ Partial Public Class frmDiskManager
 
             ' Rows are 16 px high. Y from 32 to 543 covers screen rows 2 to 33, and Y 40 gives row
             ' 2 + OffY1.
-            If ((e.Y < MaxY * 17) And (e.Y >= MaxY)) Then
+            If ((e.Y < 34 * 16) And (e.Y >= 2 * 16)) Then
 
                 AktY1 = (e.Y >> 4) + OffY1
 
@@ -364,7 +364,7 @@ Partial Public Class frmDiskManager
 
         If ((e.X >= 528) And (e.X < 1008)) Then
             oldAktY = AktY2
-            If ((e.Y < MaxY * 17) And (e.Y >= MaxY)) Then
+            If ((e.Y < 34 * 16) And (e.Y >= 2 * 16)) Then
                 AktY2 = (e.Y >> 4) + OffY2
                 If AktY2 <> oldAktY Then
                     If AktY2 < files.Count + 2 Then

@@ -834,19 +834,19 @@ Partial Module modUtility
     End Sub
 
     Public Sub EditDelBlock()
-        Dim Sing As Integer
+        Dim Sign As Integer
         Dim Start As Integer
         Dim Ende As Integer
         Dim NewLine As String
         Dim TrimLine As String
         Dim y As Integer
 
-        Sing = EditGetSign()
+        Sign = EditGetSign()
         ' Only single-line blocks are handled. EditGetSign decides which end is the start, and
         ' Ende is inclusive.
         If EditInfo.BlockStartY = EditInfo.BlockEndY Then
             y = EditInfo.BlockStartY
-            If Sing >= 0 Then
+            If Sign >= 0 Then
                 Start = EditInfo.BlockStartX
                 Ende = EditInfo.BlockEndX
             Else

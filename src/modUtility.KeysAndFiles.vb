@@ -849,7 +849,7 @@ Partial Module modUtility
     Function ParseFile() As Boolean
         Dim Pos As Integer
         Dim NextVal As Integer
-        Dim Stop_ As Boolean
+        Dim InString As Boolean
         Dim ZNr As Integer
 
         ClearSource(False)
@@ -874,12 +874,12 @@ Partial Module modUtility
 
                     Pos += 4
                     Line = Trim(Str(ZNr)) & " "
-                    Stop_ = False
+                    InString = False
                     Do While FileInfo.OrgFile(Pos) <> 0
 
                         Zeichen = FileInfo.OrgFile(Pos)
                         ' Inside quotes, bytes are copied literally and not expanded as tokens.
-                        If Not Stop_ Then
+                        If Not InString Then
                             ' A nonzero switch marks a prefix byte, and the token itself is in the
                             ' following byte of that table.
                             Additional = GetSwitch(Zeichen, False)
@@ -895,7 +895,7 @@ Partial Module modUtility
                             Text = Chr(Zeichen)
                         End If
                         If Text = Chr(34) Then
-                            Stop_ = Not Stop_
+                            InString = Not InString
                         End If
                         Line &= Text
                         Pos += 1
@@ -919,33 +919,33 @@ Partial Module modUtility
         Dim Line As Integer
 
         Try
-            Dim Stop_ As Boolean
+            Dim InString As Boolean
             Dim Zeichen As Integer
             Dim Additional As Integer
             Dim Text As String
             Dim Pos As Integer
 
             Dim NewLine As String
-            Dim LeText As String
+            Dim LineText As String
 
             For Line = 0 To MaxEditLine
-                LeText = EditLines(Line).Line.Trim
+                LineText = EditLines(Line).Line.Trim
 
                 NewLine = ""
                 Pos = 0
-                Stop_ = False
-                Do While Pos < LeText.Length
-                    Zeichen = Asc(LeText.Substring(Pos, 1))
+                InString = False
+                Do While Pos < LineText.Length
+                    Zeichen = Asc(LineText.Substring(Pos, 1))
                     ' The quote toggles before the check. An opening quote is copied literally,
                     ' and a closing quote goes through GetTokenName.
                     If Zeichen = 34 Then
-                        Stop_ = Not Stop_
+                        InString = Not InString
                     End If
-                    If Not Stop_ Then
+                    If Not InString Then
                         Additional = GetSwitch(Zeichen, False)
                         If Additional <> 0 Then
                             Pos += 1
-                            Zeichen = Asc(LeText.Substring(Pos, 1))
+                            Zeichen = Asc(LineText.Substring(Pos, 1))
                             Pos += aToken(Zeichen, Additional).Additional
                         End If
 

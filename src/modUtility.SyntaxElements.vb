@@ -19,19 +19,18 @@ Partial Module modUtility
     Private Function scGetNum(ByVal Buffer As String, ByVal p As Integer) As Integer
 
         Dim sChar As String
-        Dim lStop As Boolean          ' end of check indicator
+        Dim lGoOn As Boolean          ' False ends the check
         Dim lDotFound As Boolean      ' a dot has been found
         Dim lExpFound As Boolean      ' an exponential elem. has been found
         Dim lStartFound As Boolean    ' at least a number char has been found
 
-        ' lStop is a keep-going flag: True continues the loop, False ends it.
-        lStop = True
+        lGoOn = True
         lDotFound = False
         lExpFound = False
         lStartFound = False
 
         ' Try to get as many chars as possible
-        Do While lStop
+        Do While lGoOn
             If p < Buffer.Length Then
                 ' Valid number expected
                 sChar = Buffer.Substring(p, 1)
@@ -58,36 +57,36 @@ Partial Module modUtility
                                 p = p + 1
                                 If p >= Buffer.Length Then
                                     ' Exit & Error
-                                    lStop = False
+                                    lGoOn = False
                                     ' Here p equals Buffer.Length, so -p + 1 points back at the
                                     ' sign, which is the last char. For "12E" plus a sign (length
                                     ' 4) the result is -3.
                                     p = -p + 1
                                 End If
                             End If
-                            If lStop Then
+                            If lGoOn Then
                                 sChar = Buffer.Substring(p, 1)
                                 If (sChar < "0" Or sChar > "9") Then
                                     ' Exit & Error
                                     p = -p
-                                    lStop = False
+                                    lGoOn = False
                                 End If
                             End If
                         Else
                             ' Exit & Error
                             p = -p
-                            lStop = False
+                            lGoOn = False
                         End If
                     Else
                         lStartFound = True
                     End If
                 Else
                     ' Exit
-                    lStop = False
+                    lGoOn = False
                 End If
             Else
                 ' Exit
-                lStop = False
+                lGoOn = False
             End If
         Loop
 

@@ -26,20 +26,20 @@ Partial Module modUtility
     ''' highest used one.
     ''' </summary>
     Private Function GetSwitch(ByVal Switch As Integer, ByVal Append As Boolean) As Integer
-        ' This local MaxSwitch hides the module field; callers update that one.
-        Dim MaxSwitch As Integer = 0, i As Integer, Named As Integer
+        ' Callers update the module field MaxSwitch themselves.
+        Dim LastUsed As Integer = 0, i As Integer, Slot As Integer
 
-        Named = 0
+        Slot = 0
         For i = 0 To 9
             If aTokenSwitch(i) = Switch Then
-                Named = i : Exit For
+                Slot = i : Exit For
             End If
-            If aTokenSwitch(i) Then MaxSwitch = i
+            If aTokenSwitch(i) Then LastUsed = i
         Next i
-        If Named = 0 And Append Then
-            Named = MaxSwitch + 1 : aTokenSwitch(Named) = Switch
+        If Slot = 0 And Append Then
+            Slot = LastUsed + 1 : aTokenSwitch(Slot) = Switch
         End If
-        Return Named
+        Return Slot
     End Function
 
     Private Function GetTokenName(ByVal Token As Integer, ByVal Switch As Integer) As String

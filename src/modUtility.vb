@@ -306,12 +306,11 @@ Partial Module modUtility
 
                                     Case Else
                                         Dim j As Integer
-                                        Dim r As Integer
-                                        Dim g As Integer
-                                        Dim b As Integer
+                                        Dim Alpha As Integer
+                                        Dim Red As Integer
+                                        Dim Green As Integer
                                         ' Format is BACKCOLOR(n) = alpha, red, green, blue.
-                                        ' Despite their names, r, g and b hold alpha, red and
-                                        ' green. Only n from 0 to 5 is accepted. A value with
+                                        ' Only n from 0 to 5 is accepted. A value with
                                         ' fewer than four fields leaves the default colour
                                         ' unchanged.
                                         If aPara.Length >= 9 AndAlso aPara.Substring(0, 9) = "BACKCOLOR" Then
@@ -320,22 +319,22 @@ Partial Module modUtility
                                                 j = CInt(Val(aPara.Substring(l + 1)))
                                                 If (j >= 0) And (j <= 5) Then
                                                     ' get alpha ...
-                                                    r = CInt(Val(aData))
+                                                    Alpha = CInt(Val(aData))
                                                     l = aData.IndexOf(",")
                                                     If l > -1 Then
                                                         aData = aData.Substring(l + 1).Trim()
                                                         ' get red ...
-                                                        g = CInt(Val(aData))
+                                                        Red = CInt(Val(aData))
                                                         l = aData.IndexOf(",")
                                                         If l > -1 Then
                                                             aData = aData.Substring(l + 1).Trim()
                                                             ' get green...
-                                                            b = CInt(Val(aData))
+                                                            Green = CInt(Val(aData))
                                                             l = aData.IndexOf(",")
                                                             If l > -1 Then
                                                                 aData = aData.Substring(l + 1).Trim()
                                                                 ' get blue...
-                                                                myConfig.shBackColors(j) = Drawing.Color.FromArgb(r, g, b, CInt(Val(aData)))
+                                                                myConfig.shBackColors(j) = Drawing.Color.FromArgb(Alpha, Red, Green, CInt(Val(aData)))
                                                             End If
                                                         End If
                                                     End If
@@ -347,22 +346,22 @@ Partial Module modUtility
                                                 j = CInt(Val(aPara.Substring(l + 1)))
                                                 If (j >= 0) And (j <= 5) Then
                                                     ' get alpha ...
-                                                    r = CInt(Val(aData))
+                                                    Alpha = CInt(Val(aData))
                                                     l = aData.IndexOf(",")
                                                     If l > -1 Then
                                                         aData = aData.Substring(l + 1).Trim()
                                                         ' get red ...
-                                                        g = CInt(Val(aData))
+                                                        Red = CInt(Val(aData))
                                                         l = aData.IndexOf(",")
                                                         If l > -1 Then
                                                             aData = aData.Substring(l + 1).Trim()
                                                             ' get green...
-                                                            b = CInt(Val(aData))
+                                                            Green = CInt(Val(aData))
                                                             l = aData.IndexOf(",")
                                                             If l > -1 Then
                                                                 aData = aData.Substring(l + 1).Trim()
                                                                 ' get blue...
-                                                                myConfig.shForeColors(j) = Drawing.Color.FromArgb(r, g, b, CInt(Val(aData)))
+                                                                myConfig.shForeColors(j) = Drawing.Color.FromArgb(Alpha, Red, Green, CInt(Val(aData)))
                                                             End If
                                                         End If
                                                     End If
@@ -629,16 +628,15 @@ Partial Module modUtility
                     End If
                     Dim aPara As String = s.Substring(0, l).Trim()
                     Dim aData As String = s.Substring(l + 1).Trim()
-                    ' This local aToken hides the module-level token array inside this method.
                     ' Every line's value goes through BasVal, including DESCRIPTION, where text
                     ' gives 0. An empty value after "=" gives 0 too.
-                    Dim aToken As Integer = If(aData = "", 0, BasVal(aData))
+                    Dim Value As Integer = If(aData = "", 0, BasVal(aData))
                     Select Case aPara.ToUpper()
                         Case "CASESENSITIVE"
-                            PetCatCaseSensitive = (aToken <> 0)
+                            PetCatCaseSensitive = (Value <> 0)
 
                         Case "MULTIPLIERTYPE"
-                            PetCatMultiplierType = aToken
+                            PetCatMultiplierType = Value
 
                         ' PetCatName is not reset, so a file without DESCRIPTION keeps the
                         ' previous tokenizer's name.
@@ -660,7 +658,7 @@ Partial Module modUtility
                             Else
                                 aPetCat(PetCatAnz).Name = aPara.ToLower()
                             End If
-                            aPetCat(PetCatAnz).Token = aToken
+                            aPetCat(PetCatAnz).Token = Value
                     End Select
                 End If
             End If
