@@ -519,9 +519,9 @@ Partial Module modUtility
     End Sub
 
     Public Sub LoadToken(ByVal TokenFile As String)
-        Dim tdStream As StreamReader, Zeile As String, T1 As String = "", LineNr As Integer, IncludeFile As String
+        Dim tdStream As StreamReader, Zeile As String, T1 As String = "", Pos As Integer, Value As String
 
-        Dim lToken As Integer, l As Integer, m As Integer, j As Integer, k As Integer
+        Dim lToken As Integer, TokenAdditional As Integer, Slot As Integer, TokenIndent As Integer, TokenLineType As Integer
         Dim M1 As String, sTok As String, AbbToken As String, Syntax As String
 
         If File.Exists(TokenFile) Then
@@ -537,100 +537,100 @@ Partial Module modUtility
                         ' Includes are read in place, relative to this file's folder. Lines after
                         ' an #include therefore override its entries for the same number.
                         If Zeile.StartsWith("#include", StringComparison.Ordinal) Then
-                            IncludeFile = Zeile.Substring(8).Trim
+                            Value = Zeile.Substring(8).Trim
                             LoadToken(Path.GetDirectoryName(TokenFile) & PathSeparator & _
-                                      IncludeFile)
+                                      Value)
                         ElseIf Zeile.StartsWith("description", StringComparison.Ordinal) Then
                             ' Only the first description seen counts. An optional "=" before the
                             ' value is skipped.
                             If BasTokenName = "" Then
-                                IncludeFile = M1.Substring(11).Trim
-                                LineNr = IncludeFile.IndexOf("=")
-                                If LineNr >= 0 Then
-                                    IncludeFile = IncludeFile.Substring(LineNr + 1).Trim
+                                Value = M1.Substring(11).Trim
+                                Pos = Value.IndexOf("=")
+                                If Pos >= 0 Then
+                                    Value = Value.Substring(Pos + 1).Trim
                                 End If
-                                BasTokenName = IncludeFile
+                                BasTokenName = Value
                             End If
                         ElseIf Zeile.StartsWith("hassimplerem", StringComparison.Ordinal) Then
-                            IncludeFile = M1.Substring(12).Trim
-                            LineNr = IncludeFile.IndexOf("=")
-                            If LineNr >= 0 Then
-                                IncludeFile = IncludeFile.Substring(LineNr + 1).Trim
+                            Value = M1.Substring(12).Trim
+                            Pos = Value.IndexOf("=")
+                            If Pos >= 0 Then
+                                Value = Value.Substring(Pos + 1).Trim
                             End If
-                            HasSimpleRem = Val(IncludeFile) <> 0
+                            HasSimpleRem = Val(Value) <> 0
                         Else
                             ' Entry line format: name, optional abbreviation, number, then
                             ' key=value attributes.
-                            l = 0 : j = 0 : k = 0 : Syntax = "" : T1 = "" : AbbToken = ""
-                            LineNr = Zeile.IndexOf(",")   'Token
-                            If LineNr >= 0 Then
-                                T1 = Zeile.Substring(0, LineNr).Trim
-                                Zeile = Zeile.Substring(LineNr + 1).Trim
-                                LineNr = Zeile.IndexOf(",")   'AbbToken
-                                If LineNr >= 0 Then
-                                    AbbToken = Zeile.Substring(0, LineNr).Trim
+                            TokenAdditional = 0 : TokenIndent = 0 : TokenLineType = 0 : Syntax = "" : T1 = "" : AbbToken = ""
+                            Pos = Zeile.IndexOf(",")   'Token
+                            If Pos >= 0 Then
+                                T1 = Zeile.Substring(0, Pos).Trim
+                                Zeile = Zeile.Substring(Pos + 1).Trim
+                                Pos = Zeile.IndexOf(",")   'AbbToken
+                                If Pos >= 0 Then
+                                    AbbToken = Zeile.Substring(0, Pos).Trim
                                     ' The second field counts as the number when it starts with
                                     ' "$" or a digit. Anything else is the abbreviation.
                                     If AbbToken(0) Like "$" Or AbbToken(0) Like "[0-9]" Then
                                         AbbToken = ""
                                     Else
-                                        Zeile = Zeile.Substring(LineNr + 1).Trim
-                                        LineNr = Zeile.IndexOf(",")
+                                        Zeile = Zeile.Substring(Pos + 1).Trim
+                                        Pos = Zeile.IndexOf(",")
                                     End If
                                 End If
-                                If LineNr >= 0 Then
-                                    IncludeFile = Zeile.Substring(0, LineNr).Trim 'Tokennumber (Hex oder Dez)
-                                    Zeile = Zeile.Substring(LineNr + 1).Trim
+                                If Pos >= 0 Then
+                                    Value = Zeile.Substring(0, Pos).Trim 'Tokennumber (Hex oder Dez)
+                                    Zeile = Zeile.Substring(Pos + 1).Trim
                                 Else
-                                    IncludeFile = Zeile : Zeile = ""
+                                    Value = Zeile : Zeile = ""
                                 End If
                                 Try
                                     ' An invalid number aborts the whole load after a message.
-                                    lToken = BasVal(IncludeFile)
+                                    lToken = BasVal(Value)
                                 Catch ex As Exception
                                     lToken = -1
                                     MsgBox("Error while reading TokenFile " & TokenFile & "!" & vbCrLf & _
-                                            IncludeFile & " is no valid number!", vbCritical)
+                                            Value & " is no valid number!", vbCritical)
                                     tdStream.Close()
                                     Return
                                 End Try
                                 '<Attributes>
                                 Do While Zeile.Length > 0
                                     sTok = "" : M1 = ""
-                                    LineNr = Zeile.IndexOf("=")
-                                    If LineNr >= 0 Then
-                                        M1 = Zeile.Substring(0, LineNr).ToUpper
-                                        Zeile = Zeile.Substring(LineNr + 1).Trim
+                                    Pos = Zeile.IndexOf("=")
+                                    If Pos >= 0 Then
+                                        M1 = Zeile.Substring(0, Pos).ToUpper
+                                        Zeile = Zeile.Substring(Pos + 1).Trim
                                         If M1 = "SYNTAX" Then
                                             ' SYNTAX values are quoted and may hold commas, so the
                                             ' separator is searched after the closing quote.
                                             If Zeile.Substring(0, 1) = """" Then
-                                                LineNr = Zeile.IndexOf(""""c, 2) 'Nur bis naechstem " suchen!
-                                                If LineNr > 0 Then
-                                                    LineNr = Zeile.IndexOf(",", LineNr)
+                                                Pos = Zeile.IndexOf(""""c, 2) 'Nur bis naechstem " suchen!
+                                                If Pos > 0 Then
+                                                    Pos = Zeile.IndexOf(",", Pos)
                                                 End If
                                             Else
-                                                LineNr = -1
+                                                Pos = -1
                                             End If
                                         Else
-                                            LineNr = Zeile.IndexOf(",")
+                                            Pos = Zeile.IndexOf(",")
                                         End If
-                                        If LineNr >= 0 Then
-                                            sTok = Zeile.Substring(0, LineNr).Trim
-                                            Zeile = Zeile.Substring(LineNr + 1).Trim
+                                        If Pos >= 0 Then
+                                            sTok = Zeile.Substring(0, Pos).Trim
+                                            Zeile = Zeile.Substring(Pos + 1).Trim
                                         Else
                                             sTok = Zeile.Trim
                                             'Ab naechstem "
                                             If M1 = "SYNTAX" Then
-                                                LineNr = sTok.IndexOf(""""c, 2)
+                                                Pos = sTok.IndexOf(""""c, 2)
                                             Else
-                                                LineNr = 0
+                                                Pos = 0
                                             End If
                                             ' A ";" in the last attribute starts a comment, which is
                                             ' cut.
-                                            LineNr = sTok.IndexOf(";", LineNr)
-                                            If LineNr > 0 Then
-                                                sTok = sTok.Substring(0, LineNr).Trim
+                                            Pos = sTok.IndexOf(";", Pos)
+                                            If Pos > 0 Then
+                                                sTok = sTok.Substring(0, Pos).Trim
                                             End If
                                         End If
                                     Else
@@ -639,9 +639,9 @@ Partial Module modUtility
                                     If sTok <> "" Then
 
                                         Select Case M1
-                                            Case "INDENT" : j = BasVal(sTok)
-                                            Case "LINETYPE" : k = BasVal(sTok) 'check type of line
-                                            Case "ADDITIONAL" : l = BasVal(sTok)
+                                            Case "INDENT" : TokenIndent = BasVal(sTok)
+                                            Case "LINETYPE" : TokenLineType = BasVal(sTok) 'check type of line
+                                            Case "ADDITIONAL" : TokenAdditional = BasVal(sTok)
                                             ' Removes the surrounding quotes.
                                             Case "SYNTAX" : Syntax = sTok.Substring(1, sTok.Length - 2)
                                         End Select
@@ -649,42 +649,42 @@ Partial Module modUtility
                                 Loop
                             End If
                             '</Attributes>
-                            m = 0
+                            Slot = 0
                             ' A negative Additional skips the entry.
-                            If T1.Length > 0 And lToken >= 0 And l >= 0 Then
+                            If T1.Length > 0 And lToken >= 0 And TokenAdditional >= 0 Then
                                 ' Numbers above 255 are split: the high byte gets a slot through
                                 ' GetSwitch and the low byte indexes the table. Example: &HCE05 as
                                 ' the first two-byte prefix goes to slot 1, entry 5.
                                 If lToken > 255 Then
-                                    m = GetSwitch(lToken >> 8, True)
-                                    If m > MaxSwitch Then MaxSwitch = m
+                                    Slot = GetSwitch(lToken >> 8, True)
+                                    If Slot > MaxSwitch Then MaxSwitch = Slot
                                     lToken = lToken Mod 256
                                 End If
                                 ' pi is stored as the single character Chr(255) instead of its
                                 ' letters.
                                 If T1 = "pi" Then
-                                    aToken(lToken, m).TokenName = Chr(255)
+                                    aToken(lToken, Slot).TokenName = Chr(255)
                                 Else
-                                    aToken(lToken, m).TokenName = T1
+                                    aToken(lToken, Slot).TokenName = T1
                                 End If
-                                aToken(lToken, m).Additional = l : aToken(lToken, m).LineType = k
-                                aToken(lToken, m).Indent = j : aToken(lToken, m).Syntax = Syntax
+                                aToken(lToken, Slot).Additional = TokenAdditional : aToken(lToken, Slot).LineType = TokenLineType
+                                aToken(lToken, Slot).Indent = TokenIndent : aToken(lToken, Slot).Syntax = Syntax
                             End If
-                            If AbbToken.Length > 0 And lToken >= 0 And l >= 0 Then
-                                ' lToken was already reduced above when a name was given, so m is
+                            If AbbToken.Length > 0 And lToken >= 0 And TokenAdditional >= 0 Then
+                                ' lToken was already reduced above when a name was given, so Slot is
                                 ' reused from that step.
                                 If lToken > 255 Then
-                                    m = GetSwitch(lToken >> 8, True)
-                                    If m > MaxSwitch Then MaxSwitch = m
+                                    Slot = GetSwitch(lToken >> 8, True)
+                                    If Slot > MaxSwitch Then MaxSwitch = Slot
                                     lToken = lToken Mod 256
                                 End If
                                 If T1 = "pi" Then 'Fix Unicode PI
-                                    aToken(lToken, m).TokenAbbName = Chr(255)
+                                    aToken(lToken, Slot).TokenAbbName = Chr(255)
                                 Else
-                                    aToken(lToken, m).TokenAbbName = AbbToken
+                                    aToken(lToken, Slot).TokenAbbName = AbbToken
                                 End If
-                                aToken(lToken, m).Additional = l : aToken(lToken, m).LineType = k
-                                aToken(lToken, m).Indent = j : aToken(lToken, m).Syntax = Syntax
+                                aToken(lToken, Slot).Additional = TokenAdditional : aToken(lToken, Slot).LineType = TokenLineType
+                                aToken(lToken, Slot).Indent = TokenIndent : aToken(lToken, Slot).Syntax = Syntax
                             End If
                         End If
                     End If
