@@ -5,25 +5,25 @@ Partial Public Class frmMain
 
     Private Sub ShowOneLine(ByVal myGraphic As Graphics, ByVal Zeile As String, ByVal y As Integer, ByVal ShowSpace As Boolean)
         Dim AscCode As Integer
-        Dim Sub1 As Integer
+        Dim SizeIndex As Integer
         Dim Token As String
         Dim AktColor As Integer
         Dim InString As Boolean = False
         Dim CheckDec As Boolean
         Dim InRem As Boolean = False
-        Dim Data1 As Boolean
+        Dim InData As Boolean
         Dim TokenStart As Integer = -1
         Dim DecStart As Integer
         Dim DecEnd As Integer
         Dim sShow As String = ""
         Dim DontShowInv As Boolean = False
 
-        ' Font size 8 selects glyph set 1 in imgChars' third index, and every other size uses set
-        ' 0.
+        ' Font size 8 selects the 8x8 glyphs, index 1 of imgChars' third index, and every other
+        ' size the 16x16 glyphs, index 0.
         If EditInfo.FontSize = 8 Then
-            Sub1 = 1
+            SizeIndex = 1
         Else
-            Sub1 = 0
+            SizeIndex = 0
         End If
 
         If EditInfo.IsLabel Then
@@ -42,7 +42,7 @@ Partial Public Class frmMain
             End If
         End If
         AktColor = 0
-        Data1 = False
+        InData = False
         For i As Integer = 0 To Zeile.Length - 1
             ' Characters left of OffX are still tokenised so colour state stays right when
             ' scrolled sideways. Only drawing is gated at the OffX check below, and characters
@@ -84,10 +84,10 @@ Partial Public Class frmMain
                         Dim vTokenType As Integer
 
                         ' Inside DATA nothing is tokenised until a ':' ends the statement.
-                        If Data1 Then
+                        If InData Then
                             Token = ""
                             If (AscCode And 127) = 58 Then
-                                Data1 = False
+                                InData = False
                             End If
                         Else
                             Token = GetToken(Zeile.Substring(i))
@@ -98,7 +98,7 @@ Partial Public Class frmMain
                             CheckDec = False
                         ElseIf Token = "data" Then
                             CheckDec = False
-                            Data1 = True
+                            InData = True
                         ElseIf Token <> "" Then
                             ' Number colouring stays on only if no '=' comes before the next ':'
                             ' or the line end in the rest of the line. "goto 100" keeps it, while
@@ -160,7 +160,7 @@ Partial Public Class frmMain
                     ' ShowText paints on a cleared background and can skip spaces. ShowLine passes
                     ' True so spaces overdraw the old pixels.
                     If AscCode <> 32 Or ShowSpace Then
-                        myGraphic.DrawImageUnscaled(imgChars(AscCode, EditInfo.FontNr, Sub1, AktColor), (i - EditInfo.OffX) * EditInfo.FontSize, (y - EditInfo.OffY) * EditInfo.FontSize + MinY)
+                        myGraphic.DrawImageUnscaled(imgChars(AscCode, EditInfo.FontNr, SizeIndex, AktColor), (i - EditInfo.OffX) * EditInfo.FontSize, (y - EditInfo.OffY) * EditInfo.FontSize + MinY)
                     End If
                     ' The insert cursor is a narrow bar at the left of the cell, white on a
                     ' reversed glyph and black otherwise.
@@ -183,7 +183,7 @@ Partial Public Class frmMain
             For i As Integer = 0 To sShow.Length - 1
                 AscCode = Asc(sShow.Substring(i, 1))
                 AscCode += 128
-                myGraphic.DrawImageUnscaled(imgChars(AscCode, EditInfo.FontNr, Sub1, AktColor), (EditInfo.MaxX + i) * EditInfo.FontSize, (y - EditInfo.OffY) * EditInfo.FontSize + MinY)
+                myGraphic.DrawImageUnscaled(imgChars(AscCode, EditInfo.FontNr, SizeIndex, AktColor), (EditInfo.MaxX + i) * EditInfo.FontSize, (y - EditInfo.OffY) * EditInfo.FontSize + MinY)
             Next
         End If
 
