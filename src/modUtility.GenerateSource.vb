@@ -7,13 +7,13 @@ Partial Module modUtility
 
     Public Function GenerateBasicSource(ByVal Crunch As Boolean) As Boolean
         Dim RealLabel As Integer
-        Dim EActiveIf As New Collection
-        Dim BActiveIf As New Collection
-        Dim DActiveIf As New Collection
-        Dim DoActiveIf As New Collection
-        Dim TActiveIf As New Collection
+        Dim IfsWithElse As New Collection
+        Dim OpenIfs As New Collection
+        Dim OpenRepeats As New Collection
+        Dim OpenDos As New Collection
+        Dim OpenWhiles As New Collection
 
-        Dim ids As New Collection
+        Dim OpenLoops As New Collection
 
         Dim ZNr As Integer
 
@@ -44,18 +44,18 @@ Partial Module modUtility
             Dim If_Nr As Integer
             Dim While_Nr As Integer
             Dim Repeat_Nr As Integer
-            Dim Cont As Integer
+            Dim LineIndex As Integer
             Dim Do_Nr As Integer
 
             If_Nr = 0
             While_Nr = 0
             Repeat_Nr = 0
-            Cont = 0
+            LineIndex = 0
             Do_Nr = 0
 
             ' Unlike a For bound, this condition re-reads MaxEditLine on every pass.
-            Do While Cont <= MaxEditLine
-                ActLine = DelSpaces(EditLines(Cont).Line.Trim, True)
+            Do While LineIndex <= MaxEditLine
+                ActLine = DelSpaces(EditLines(LineIndex).Line.Trim, True)
 
                 'IF ... THEN ... ELSE ... ENDIF
 
@@ -69,29 +69,29 @@ Partial Module modUtility
                     If_Nr = If_Nr + 1
                     ' Collections are 1-based, so Item(Count) is the innermost open block and
                     ' Remove(Count) pops it.
-                    BActiveIf.Add(If_Nr, If_Nr.ToString)
+                    OpenIfs.Add(If_Nr, If_Nr.ToString)
                     ActLine = ActLine & " LBL_IF" & If_Nr.ToString
-                    EditLines(Cont).Line = ActLine
+                    EditLines(LineIndex).Line = ActLine
                     ' From here ActLine holds the inserted GOTO, so the remaining checks in this
                     ' pass test that line rather than the IF.
                     ActLine = "GOTO LBL_IF2_" & If_Nr.ToString
-                    EditInsertLine(ActLine, Cont + 1)
-                    EditInsertLine("LBL_IF" & If_Nr.ToString & ":", Cont + 2)
+                    EditInsertLine(ActLine, LineIndex + 1)
+                    EditInsertLine("LBL_IF" & If_Nr.ToString & ":", LineIndex + 2)
                 End If
 
                 If ActLine.Length = 4 AndAlso ActLine = "ELSE" Then
-                    If BActiveIf.Count > 0 Then
-                        EditLines(Cont).Line = "GOTO LBL_IFENDE" & BActiveIf(BActiveIf.Count).ToString
-                        ActLine = "LBL_IF2_" & BActiveIf(BActiveIf.Count).ToString & ":"
-                        EditInsertLine(ActLine, Cont + 1)
-                        ' EActiveIf records that this IF has an ELSE. ENDIF compares it with the
+                    If OpenIfs.Count > 0 Then
+                        EditLines(LineIndex).Line = "GOTO LBL_IFENDE" & OpenIfs(OpenIfs.Count).ToString
+                        ActLine = "LBL_IF2_" & OpenIfs(OpenIfs.Count).ToString & ":"
+                        EditInsertLine(ActLine, LineIndex + 1)
+                        ' IfsWithElse records that this IF has an ELSE. ENDIF compares it with the
                         ' innermost open IF to choose which label to emit.
-                        EActiveIf.Add(BActiveIf(BActiveIf.Count), BActiveIf(BActiveIf.Count).ToString)
+                        IfsWithElse.Add(OpenIfs(OpenIfs.Count), OpenIfs(OpenIfs.Count).ToString)
                     Else
                         ' Any unmatched block statement puts back the saved source and returns
                         ' False. The reported number is the zero-based position in the line list
                         ' as already modified, inserted lines included.
-                        MsgBox("ELSE without IF in or before line " & Cont.ToString, MsgBoxStyle.Information)
+                        MsgBox("ELSE without IF in or before line " & LineIndex.ToString, MsgBoxStyle.Information)
                         EditRestoreSource()
                         GenerateBasicSource = False
                         Exit Function
@@ -99,23 +99,23 @@ Partial Module modUtility
                 End If
 
                 If ActLine.Length = 5 AndAlso ActLine = "ENDIF" Then
-                    If BActiveIf.Count > 0 Then
-                        If EActiveIf.Count > 0 Then
+                    If OpenIfs.Count > 0 Then
+                        If IfsWithElse.Count > 0 Then
                             ' With an ELSE, the end label is LBL_IFENDEn, the target of the GOTO
                             ' that replaced ELSE. Without one, ENDIF itself becomes LBL_IF2_n, the
                             ' target for a false condition.
-                            If CInt(EActiveIf.Item(EActiveIf.Count)) = CInt(BActiveIf.Item(BActiveIf.Count)) Then
-                                EditLines(Cont).Line = "LBL_IFENDE" & BActiveIf.Item(BActiveIf.Count).ToString & ":"
-                                EActiveIf.Remove(EActiveIf.Count)
+                            If CInt(IfsWithElse.Item(IfsWithElse.Count)) = CInt(OpenIfs.Item(OpenIfs.Count)) Then
+                                EditLines(LineIndex).Line = "LBL_IFENDE" & OpenIfs.Item(OpenIfs.Count).ToString & ":"
+                                IfsWithElse.Remove(IfsWithElse.Count)
                             Else
-                                EditLines(Cont).Line = "LBL_IF2_" & BActiveIf.Item(BActiveIf.Count).ToString & ":"
+                                EditLines(LineIndex).Line = "LBL_IF2_" & OpenIfs.Item(OpenIfs.Count).ToString & ":"
                             End If
                         Else
-                            EditLines(Cont).Line = "LBL_IF2_" & BActiveIf.Item(BActiveIf.Count).ToString & ":"
+                            EditLines(LineIndex).Line = "LBL_IF2_" & OpenIfs.Item(OpenIfs.Count).ToString & ":"
                         End If
-                        BActiveIf.Remove(BActiveIf.Count)
+                        OpenIfs.Remove(OpenIfs.Count)
                     Else
-                        MsgBox("ENDIF without IF in or before line " & Cont.ToString, MsgBoxStyle.Information)
+                        MsgBox("ENDIF without IF in or before line " & LineIndex.ToString, MsgBoxStyle.Information)
                         EditRestoreSource()
                         GenerateBasicSource = False
                         Exit Function
@@ -126,28 +126,28 @@ Partial Module modUtility
 
                 If ActLine.Length >= 5 AndAlso ActLine.Substring(0, 5) = "WHILE" Then
                     While_Nr = While_Nr + 1
-                    ' ids is a stack of open loop kinds, with keys like "WHILE3", so EXIT and
+                    ' OpenLoops is a stack of open loop kinds, with keys like "WHILE3", so EXIT and
                     ' CONTINUE act on the innermost WHILE, REPEAT or DO. Each kind also keeps its
                     ' own number stack.
-                    ids.Add("WHILE", "WHILE" & While_Nr.ToString)
-                    TActiveIf.Add(While_Nr, While_Nr.ToString)
-                    ' The entry label goes before the WHILE line, and Cont is advanced so it still
+                    OpenLoops.Add("WHILE", "WHILE" & While_Nr.ToString)
+                    OpenWhiles.Add(While_Nr, While_Nr.ToString)
+                    ' The entry label goes before the WHILE line, and LineIndex is advanced so it still
                     ' points at the rewritten test. Example: loop 1 with condition X<5 becomes
                     ' "LBL_WHILE_1:" followed by "IF NOT(X<5) THEN LBL_WHILE_END_1".
-                    EditInsertLine("LBL_WHILE_" & While_Nr.ToString & ":", Cont)
-                    Cont = Cont + 1
+                    EditInsertLine("LBL_WHILE_" & While_Nr.ToString & ":", LineIndex)
+                    LineIndex = LineIndex + 1
                     ActLine = "IF NOT(" & ActLine.Substring(5) & ") THEN LBL_WHILE_END_" & While_Nr.ToString
-                    EditLines(Cont).Line = ActLine
+                    EditLines(LineIndex).Line = ActLine
                 End If
 
                 If ActLine.Length = 4 AndAlso ActLine = "WEND" Then
-                    If TActiveIf.Count > 0 Then
-                        EditLines(Cont).Line = "GOTO LBL_WHILE_" & TActiveIf.Item(TActiveIf.Count).ToString
-                        EditInsertLine("LBL_WHILE_END_" & TActiveIf.Item(TActiveIf.Count).ToString & ":", Cont + 1)
-                        TActiveIf.Remove(TActiveIf.Count)
-                        If ids.Count > 0 Then ids.Remove(ids.Count)
+                    If OpenWhiles.Count > 0 Then
+                        EditLines(LineIndex).Line = "GOTO LBL_WHILE_" & OpenWhiles.Item(OpenWhiles.Count).ToString
+                        EditInsertLine("LBL_WHILE_END_" & OpenWhiles.Item(OpenWhiles.Count).ToString & ":", LineIndex + 1)
+                        OpenWhiles.Remove(OpenWhiles.Count)
+                        If OpenLoops.Count > 0 Then OpenLoops.Remove(OpenLoops.Count)
                     Else
-                        MsgBox("WEND without WHILE in or before line " & Cont.ToString, MsgBoxStyle.Information)
+                        MsgBox("WEND without WHILE in or before line " & LineIndex.ToString, MsgBoxStyle.Information)
                         EditRestoreSource()
                         GenerateBasicSource = False
                         Exit Function
@@ -158,23 +158,23 @@ Partial Module modUtility
 
                 If ActLine.Length = 6 AndAlso ActLine = "REPEAT" Then
                     Repeat_Nr = Repeat_Nr + 1
-                    ids.Add("REPEAT", "REPEAT" & Repeat_Nr.ToString)
-                    DActiveIf.Add(Repeat_Nr, Repeat_Nr.ToString)
+                    OpenLoops.Add("REPEAT", "REPEAT" & Repeat_Nr.ToString)
+                    OpenRepeats.Add(Repeat_Nr, Repeat_Nr.ToString)
                     ActLine = "LBL_REPEAT_" & Repeat_Nr.ToString & ":"
-                    EditLines(Cont).Line = ActLine
+                    EditLines(LineIndex).Line = ActLine
                 End If
 
                 If ActLine.Length >= 5 AndAlso ActLine.Substring(0, 5) = "UNTIL" Then
-                    If DActiveIf.Count > 0 Then
+                    If OpenRepeats.Count > 0 Then
                         ' The loop jumps back while the condition is still false. The end label
                         ' inserted after it exists as the EXIT target.
-                        ActLine = "IF NOT (" & ActLine.Substring(5) & ") THEN LBL_REPEAT_" & DActiveIf.Item(DActiveIf.Count).ToString
-                        EditLines(Cont).Line = ActLine
-                        EditInsertLine("LBL_REPEAT_END_" & DActiveIf.Item(DActiveIf.Count).ToString & ":", Cont + 1)
-                        DActiveIf.Remove(DActiveIf.Count)
-                        If ids.Count > 0 Then ids.Remove(ids.Count)
+                        ActLine = "IF NOT (" & ActLine.Substring(5) & ") THEN LBL_REPEAT_" & OpenRepeats.Item(OpenRepeats.Count).ToString
+                        EditLines(LineIndex).Line = ActLine
+                        EditInsertLine("LBL_REPEAT_END_" & OpenRepeats.Item(OpenRepeats.Count).ToString & ":", LineIndex + 1)
+                        OpenRepeats.Remove(OpenRepeats.Count)
+                        If OpenLoops.Count > 0 Then OpenLoops.Remove(OpenLoops.Count)
                     Else
-                        MsgBox("UNTIL without REPEAT in or before line " & Cont.ToString, MsgBoxStyle.Information)
+                        MsgBox("UNTIL without REPEAT in or before line " & LineIndex.ToString, MsgBoxStyle.Information)
                         EditRestoreSource()
                         GenerateBasicSource = False
                         Exit Function
@@ -185,23 +185,23 @@ Partial Module modUtility
 
                 If ActLine.Length = 2 AndAlso ActLine = "DO" Then
                     Do_Nr = Do_Nr + 1
-                    ids.Add("DO", "DO" & Do_Nr.ToString)
-                    DoActiveIf.Add(Do_Nr, Do_Nr.ToString)
+                    OpenLoops.Add("DO", "DO" & Do_Nr.ToString)
+                    OpenDos.Add(Do_Nr, Do_Nr.ToString)
                     ActLine = "LBL_DO_" & Do_Nr.ToString & ":"
-                    EditLines(Cont).Line = ActLine
+                    EditLines(LineIndex).Line = ActLine
                 End If
                 If ActLine.Length >= 4 AndAlso ActLine.Substring(0, 4) = "LOOP" Then
-                    If DoActiveIf.Count > 0 Then
+                    If OpenDos.Count > 0 Then
                         ' LOOP becomes an unconditional jump back to the DO label. The inserted
                         ' end label is the EXIT target.
-                        ActLine = "GOTO LBL_DO_" & DoActiveIf.Item(DoActiveIf.Count).ToString
-                        EditLines(Cont).Line = ActLine
-                        ActLine = "LBL_DO_END_" & DoActiveIf.Item(DoActiveIf.Count).ToString & ":"
-                        EditInsertLine(ActLine, Cont + 1)
-                        DoActiveIf.Remove(DoActiveIf.Count)
-                        If ids.Count > 0 Then ids.Remove(ids.Count)
+                        ActLine = "GOTO LBL_DO_" & OpenDos.Item(OpenDos.Count).ToString
+                        EditLines(LineIndex).Line = ActLine
+                        ActLine = "LBL_DO_END_" & OpenDos.Item(OpenDos.Count).ToString & ":"
+                        EditInsertLine(ActLine, LineIndex + 1)
+                        OpenDos.Remove(OpenDos.Count)
+                        If OpenLoops.Count > 0 Then OpenLoops.Remove(OpenLoops.Count)
                     Else
-                        MsgBox("LOOP without DO in or before line " & Cont.ToString, MsgBoxStyle.Information)
+                        MsgBox("LOOP without DO in or before line " & LineIndex.ToString, MsgBoxStyle.Information)
                         EditRestoreSource()
                         GenerateBasicSource = False
                         Exit Function
@@ -210,18 +210,18 @@ Partial Module modUtility
 
                 'EXIT
                 If ActLine.Length >= 4 AndAlso ActLine.Substring(ActLine.Length - 4, 4) = "EXIT" Then
-                    If ids.Count > 0 Then
-                        Dim id = CStr(ids(ids.Count))
+                    If OpenLoops.Count > 0 Then
+                        Dim id = CStr(OpenLoops(OpenLoops.Count))
                         If id = "DO" Then
-                            ActLine = ActLine.Substring(0, ActLine.Length - 4) & " GOTO LBL_DO_END_" & DoActiveIf(DoActiveIf.Count).ToString
+                            ActLine = ActLine.Substring(0, ActLine.Length - 4) & " GOTO LBL_DO_END_" & OpenDos(OpenDos.Count).ToString
                         ElseIf id = "WHILE" Then
-                            ActLine = ActLine.Substring(0, ActLine.Length - 4) & " GOTO LBL_WHILE_END_" & TActiveIf(TActiveIf.Count).ToString
+                            ActLine = ActLine.Substring(0, ActLine.Length - 4) & " GOTO LBL_WHILE_END_" & OpenWhiles(OpenWhiles.Count).ToString
                         ElseIf id = "REPEAT" Then
-                            ActLine = ActLine.Substring(0, ActLine.Length - 4) & " GOTO LBL_REPEAT_END_" & DActiveIf(DActiveIf.Count).ToString
+                            ActLine = ActLine.Substring(0, ActLine.Length - 4) & " GOTO LBL_REPEAT_END_" & OpenRepeats(OpenRepeats.Count).ToString
                         End If
-                        EditLines(Cont).Line = ActLine
+                        EditLines(LineIndex).Line = ActLine
                     Else
-                        MsgBox("EXIT without WHILE/REPEAT/DO in or before line " & Cont.ToString, MsgBoxStyle.Information)
+                        MsgBox("EXIT without WHILE/REPEAT/DO in or before line " & LineIndex.ToString, MsgBoxStyle.Information)
                         EditRestoreSource()
                         GenerateBasicSource = False
                         Exit Function
@@ -230,25 +230,25 @@ Partial Module modUtility
 
                 'CONTINUE
                 If ActLine.Length >= 8 AndAlso ActLine.Substring(ActLine.Length - 8, 8) = "CONTINUE" Then
-                    If ids.Count > 0 Then
-                        Dim id = CStr(ids(ids.Count))
+                    If OpenLoops.Count > 0 Then
+                        Dim id = CStr(OpenLoops(OpenLoops.Count))
                         If id = "DO" Then
-                            ActLine = ActLine.Substring(0, ActLine.Length - 8) & " GOTO LBL_DO_" & DoActiveIf(DoActiveIf.Count).ToString
+                            ActLine = ActLine.Substring(0, ActLine.Length - 8) & " GOTO LBL_DO_" & OpenDos(OpenDos.Count).ToString
                         ElseIf id = "WHILE" Then
-                            ActLine = ActLine.Substring(0, ActLine.Length - 8) & " GOTO LBL_WHILE_" & TActiveIf(TActiveIf.Count).ToString
+                            ActLine = ActLine.Substring(0, ActLine.Length - 8) & " GOTO LBL_WHILE_" & OpenWhiles(OpenWhiles.Count).ToString
                         ElseIf id = "REPEAT" Then
-                            ActLine = ActLine.Substring(0, ActLine.Length - 8) & " GOTO LBL_REPEAT_" & DActiveIf(DActiveIf.Count).ToString
+                            ActLine = ActLine.Substring(0, ActLine.Length - 8) & " GOTO LBL_REPEAT_" & OpenRepeats(OpenRepeats.Count).ToString
                         End If
-                        EditLines(Cont).Line = ActLine
+                        EditLines(LineIndex).Line = ActLine
                     Else
-                        MsgBox("CONTINUE without WHILE/REPEAT/DO in or before line " & Cont.ToString, MsgBoxStyle.Information)
+                        MsgBox("CONTINUE without WHILE/REPEAT/DO in or before line " & LineIndex.ToString, MsgBoxStyle.Information)
                         EditRestoreSource()
                         GenerateBasicSource = False
                         Exit Function
                     End If
                 End If
 
-                Cont = Cont + 1
+                LineIndex = LineIndex + 1
             Loop
         End If
 
@@ -502,64 +502,64 @@ Partial Module modUtility
                            ByVal OrgType As String) As String
         Dim I As Integer
         Dim J As Integer
-        Dim Dummy As String, FoundRef As Boolean
+        Dim NewName As String, FoundFree As Boolean
         Dim Ref As Integer
 
-        FoundRef = False
+        FoundFree = False
 
-        Dummy = OrgVar.Substring(0, 1)
+        NewName = OrgVar.Substring(0, 1)
 
         I = 1
-        Do While Not FoundRef And I < OrgVar.Length
-            Ref = GetRef(Dummy & OrgVar.Substring(I, 1) & OrgType)
+        Do While Not FoundFree And I < OrgVar.Length
+            Ref = GetRef(NewName & OrgVar.Substring(I, 1) & OrgType)
             If Ref = -1 Then
-                FoundRef = True
-                Dummy = Dummy & OrgVar.Substring(I, 1)
+                FoundFree = True
+                NewName = NewName & OrgVar.Substring(I, 1)
             Else
                 I = I + 1
             End If
         Loop
 
-        If Not FoundRef Then
+        If Not FoundFree Then
             For I = 0 To 9
-                Ref = GetRef(Dummy & I & OrgType)
+                Ref = GetRef(NewName & I & OrgType)
                 If Ref = -1 Then
-                    FoundRef = True
-                    Dummy = Dummy & I
+                    FoundFree = True
+                    NewName = NewName & I
                     Exit For
                 End If
             Next I
         End If
 
-        If Not FoundRef Then
+        If Not FoundFree Then
             For I = Asc("A") To Asc("Z")
                 For J = Asc("A") To Asc("Z")
-                    Dummy = Chr(I) & Chr(J)
-                    Ref = GetRef(Dummy & OrgType)
+                    NewName = Chr(I) & Chr(J)
+                    Ref = GetRef(NewName & OrgType)
                     If Ref = -1 Then
-                        FoundRef = True
+                        FoundFree = True
                         Exit For
                     End If
                 Next J
-                If Not FoundRef Then
+                If Not FoundFree Then
                     For J = Asc("0") To Asc("9")
-                        Dummy = Chr(I) & Chr(J)
-                        Ref = GetRef(Dummy & OrgType)
+                        NewName = Chr(I) & Chr(J)
+                        Ref = GetRef(NewName & OrgType)
                         If Ref = -1 Then
-                            FoundRef = True
+                            FoundFree = True
                             Exit For
                         End If
                     Next J
                 End If
-                If FoundRef Then Exit For
+                If FoundFree Then Exit For
             Next I
         End If
 
-        If Not FoundRef Then
-            Dummy = ""
+        If Not FoundFree Then
+            NewName = ""
         End If
 
-        XVar = Dummy
+        XVar = NewName
     End Function
 
     Public Sub EditRestoreSource()
