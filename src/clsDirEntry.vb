@@ -79,7 +79,7 @@ Public Class clsDirEntry
         FileScratched = True
         FileLocked = False
         FileSize = 0
-        FileType = 0
+        FileType = FileTypeEnum.DEL
         FirstSector = 0
         FirstSectorSS = 0
         FirstTrack = 0

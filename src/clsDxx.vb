@@ -651,7 +651,7 @@ Public Class clsDxx
         Else
             ' SaveFile leaves out the last element, the spare one of TokenizeProg's arrays.
             ReDim Preserve Data(Data.Length)
-            Res = SaveFile(OrgName, Data, 2)
+            Res = SaveFile(OrgName, Data, clsDirEntry.FileTypeEnum.PRG)
         End If
         Return (Res)
     End Function
@@ -734,7 +734,7 @@ Public Class clsDxx
         If (FoundEntry And Not NoDirSpace) Then
 
             ' Then set the basic values and filename
-            Directory(FoundIndex).FileType = 0
+            Directory(FoundIndex).FileType = clsDirEntry.FileTypeEnum.DEL
             Directory(FoundIndex).FileScratched = False
             Directory(FoundIndex).FileLocked = False
             Directory(FoundIndex).FileSize = 0

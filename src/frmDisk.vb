@@ -57,7 +57,7 @@ Public Class frmDisk
         Dim x As Integer
 
         x = 0
-        If Directory.FileType = 0 Then
+        If Directory.FileType = clsDirEntry.FileTypeEnum.DEL Then
             s = "    0"
         Else
             s = Directory.NumBlocks.ToString.PadLeft(5)
@@ -77,13 +77,13 @@ Public Class frmDisk
         End If
         x = x + 16 + 2
         Select Case Directory.FileType
-            Case 0
+            Case clsDirEntry.FileTypeEnum.DEL
                 s = "DEL"
-            Case 2
+            Case clsDirEntry.FileTypeEnum.PRG
                 s = "PRG"
-            Case 4
+            Case clsDirEntry.FileTypeEnum.REL
                 s = "REL"
-            Case 1
+            Case clsDirEntry.FileTypeEnum.SEQ
                 s = "SEQ"
             Case Else
                 s = "ILL"
@@ -100,7 +100,7 @@ Public Class frmDisk
         End If
         ShowString(s, x, y, 5, myGraphic, False)
         x = x + 5 + 2
-        If Directory.FileType = 0 Then
+        If Directory.FileType = clsDirEntry.FileTypeEnum.DEL Then
             s = "     0"
         Else
             s = Directory.NumBytes.ToString.PadLeft(6)

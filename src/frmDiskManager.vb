@@ -58,7 +58,7 @@ Partial Public Class frmDiskManager
 
         x = 0
 
-        If Directory.FileType = 0 Then
+        If Directory.FileType = clsDirEntry.FileTypeEnum.DEL Then
             s = "    0"
         Else
             s = Directory.NumBlocks.ToString.PadLeft(5)
@@ -80,16 +80,16 @@ Partial Public Class frmDiskManager
 
         Select Case Directory.FileType
 
-            Case 0
+            Case clsDirEntry.FileTypeEnum.DEL
                 s = "DEL"
 
-            Case 2
+            Case clsDirEntry.FileTypeEnum.PRG
                 s = "PRG"
 
-            Case 4
+            Case clsDirEntry.FileTypeEnum.REL
                 s = "REL"
 
-            Case 1
+            Case clsDirEntry.FileTypeEnum.SEQ
                 s = "SEQ"
 
             Case Else

@@ -75,8 +75,8 @@ Partial Public Class frmMain
                         LoadPETSCIIFromDiskToolStripMenuItem.Enabled = True
                         SavePETSCIIToDiskToolStripMenuItem.Enabled = True
                         DiskSelFile = VICEtoCBM(cmd)
-                        ' Type 2 makes LoadAnyDiskFile read the entry as a program file.
-                        DiskSelType = 2
+                        ' PRG makes LoadAnyDiskFile read the entry as a program file.
+                        DiskSelType = clsDirEntry.FileTypeEnum.PRG
                         If cmd <> "" Then
                             LoadAnyDiskFile(DiskSelFile, False, False)
                             LastLoadFromImage = True
@@ -207,10 +207,10 @@ Partial Public Class frmMain
 
     Private Sub LoadAnyDiskFile(ByVal FName As String, Optional ByVal isTxt As Boolean = False, Optional ByVal lPetCat As Boolean = False)
         If DiskOpen Then
-            ' Type 0 returns before the mode menus are reset. Type 2 loads a program, and any
+            ' Type 0 returns before the mode menus are reset. PRG loads a program, and any
             ' other type loads text.
             If DiskSelType = 0 Then Exit Sub
-            If DiskSelType = 2 Then
+            If DiskSelType = clsDirEntry.FileTypeEnum.PRG Then
                 LoadDiskPrgFile(FName)
             Else
                 LoadDiskTxtFile(FName)

@@ -139,7 +139,7 @@ Partial Module modUtility
         Dim found_lnr0 As Boolean
         Dim ZNr As Integer
         Dim Count As Integer
-        Dim st As Boolean
+        Dim Duplicate As Boolean
         Dim act_nr As Integer
         Dim Zeile As String
         Dim JumpPos As Integer
@@ -184,19 +184,19 @@ Partial Module modUtility
 
 
         '=== Check if renumbering generates duplicate line numbers ...
-        st = False
+        Duplicate = False
         ' Collection indices start at 1. This compares every pair of new numbers, so a clash, such
         ' as a range number landing on an untouched line, aborts before any line is changed.
         For Count = 1 To cList.Count - 1
             ZNr = CInt(cList.Item(Count))
             For act_nr = Count + 1 To cList.Count
 
-                If CInt(cList.Item(act_nr)) = ZNr Then st = True
+                If CInt(cList.Item(act_nr)) = ZNr Then Duplicate = True
 
             Next
         Next
 
-        If st = True Then  ' throw an error message and exit the sub!
+        If Duplicate = True Then  ' throw an error message and exit the sub!
             MsgBox("Problem!" & vbCrLf & "Renumber generates duplicate line numbers!", MsgBoxStyle.Critical)
             Exit Sub
         End If
