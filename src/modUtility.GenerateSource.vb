@@ -1,8 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports VB = Microsoft.VisualBasic
-
 Partial Module modUtility
 
     Public Function GenerateBasicSource(ByVal Crunch As Boolean) As Boolean
@@ -262,27 +260,27 @@ Partial Module modUtility
                     ' The merged line before a label is flushed first.
                     If NextLine.Substring(NextLine.Length - 1, 1) = ":" Then
                         If CrunchLine <> "" Then
-                            BasSource = BasSource & CrunchLine & VB.vbCrLf
+                            BasSource = BasSource & CrunchLine & vbCrLf
                             CrunchLine = ""
                         End If
-                        BasSource = BasSource & NextLine & VB.vbCrLf
+                        BasSource = BasSource & NextLine & vbCrLf
                     Else
                         If NextLine.Substring(0, 1) = "'" Then
                             If HasSimpleRem Then
                                 If CrunchLine <> "" Then
-                                    BasSource = BasSource & CrunchLine & VB.vbCrLf
+                                    BasSource = BasSource & CrunchLine & vbCrLf
                                     CrunchLine = ""
                                 End If
-                                BasSource = BasSource & NextLine & VB.vbCrLf
+                                BasSource = BasSource & NextLine & vbCrLf
                             Else
                                 ' Without simple REMs, only "'#" numbering directives survive
                                 ' crunching; other comments are dropped.
                                 If NextLine.Substring(1).Trim.StartsWith("#", StringComparison.Ordinal) Then
                                     If CrunchLine <> "" Then
-                                        BasSource = BasSource & CrunchLine & VB.vbCrLf
+                                        BasSource = BasSource & CrunchLine & vbCrLf
                                         CrunchLine = ""
                                     End If
-                                    BasSource = BasSource & NextLine & VB.vbCrLf
+                                    BasSource = BasSource & NextLine & vbCrLf
                                 Else
                                     NextLine = ""
                                 End If
@@ -301,7 +299,7 @@ Partial Module modUtility
                                 End If
                                 CrunchLine = CrunchLine & NextLine
                             Else
-                                BasSource = BasSource & CrunchLine & VB.vbCrLf
+                                BasSource = BasSource & CrunchLine & vbCrLf
                                 CrunchLine = NextLine
                             End If
                         End If
@@ -313,12 +311,12 @@ Partial Module modUtility
                 ' a plain substring test, so a name containing these letters also ends the line
                 ' early.
                 If (CrunchLine.IndexOf("REM") >= 0) Or (CrunchLine.IndexOf("IF") >= 0) Then
-                    BasSource = BasSource & CrunchLine & VB.vbCrLf
+                    BasSource = BasSource & CrunchLine & vbCrLf
                     CrunchLine = ""
                 End If
             Next I
             If CrunchLine <> "" Then
-                BasSource = BasSource & CrunchLine & VB.vbCrLf
+                BasSource = BasSource & CrunchLine & vbCrLf
             End If
             If BasSource <> "" Then
                 ' The editor's lines are replaced by the crunched result, so the numbering passes
@@ -402,7 +400,7 @@ Partial Module modUtility
                     If NextLine.Substring(NextLine.Length - 1, 1) <> ":" Then
                         NextLine = RealLabel.ToString & " " & DeSpace(ReplaceLabels(NextLine), False)
                         RealLabel = RealLabel + ZNr
-                        BasSource = BasSource & NextLine & VB.vbCrLf
+                        BasSource = BasSource & NextLine & vbCrLf
                     Else
                         ' A label on the final line has no statement after it, so a numbered REM
                         ' is emitted to give jumps to it a target.
