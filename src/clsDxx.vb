@@ -625,12 +625,12 @@ Public Class clsDxx
     
     Public Function CopyToHost(ByVal OrgName As String, ByVal HostName As String) As Boolean
         Dim Res As Boolean = True
-        Dim Test() As Byte = GetFile(OrgName)
-        If (Test.Length = 0) Then
+        Dim Data() As Byte = GetFile(OrgName)
+        If (Data.Length = 0) Then
             Res = False
         Else
             Try
-                System.IO.File.WriteAllBytes(HostName, Test)
+                System.IO.File.WriteAllBytes(HostName, Data)
             Catch ex As Exception
                 Res = False
             End Try
