@@ -111,16 +111,16 @@ Public Class frmDisk
     Private Sub ShowDir()
         Dim i As Integer
         Dim y As Integer
-        Dim E As Graphics
+        Dim myGraphics As Graphics
 
         If DiskOpen Then
 
             ' MaxEntry is recounted on every draw, so the wheel and the keys use the count from
             ' the last paint.
             MaxEntry = 0
-            E = Graphics.FromHwnd(Me.Handle)
-            ShowString(DiskImage.FreeBlocks.ToString.PadRight(5) & "  " & DiskImage.BAM.DiskName.PadRight(16) & "  " & DiskImage.BAM.DiskID & DiskImage.BAM.Filler & DiskImage.BAM.DOSVersion & "        ", 0, 0, 38, E, True, 5)
-            ShowString("BLOCKS    FILENAMES        TYPE  BYTES", 0, 1, 38, E, False, 5)
+            myGraphics = Graphics.FromHwnd(Me.Handle)
+            ShowString(DiskImage.FreeBlocks.ToString.PadRight(5) & "  " & DiskImage.BAM.DiskName.PadRight(16) & "  " & DiskImage.BAM.DiskID & DiskImage.BAM.Filler & DiskImage.BAM.DOSVersion & "        ", 0, 0, 38, myGraphics, True, 5)
+            ShowString("BLOCKS    FILENAMES        TYPE  BYTES", 0, 1, 38, myGraphics, False, 5)
             y = 2
             For i = 0 To DiskImage.DirEntries - 1
                 If Not DiskImage.Directory(i).FileScratched Then
@@ -128,18 +128,18 @@ Public Class frmDisk
                     ' header rows, and screen rows 2 to 33 hold MaxY (32) entries. Scratched
                     ' entries take no row.
                     If (y >= OffY + 2) And ((y - OffY) < (34)) Then
-                        ShowFileInfo(DiskImage.Directory(i), y - OffY, E, y = AktY)
+                        ShowFileInfo(DiskImage.Directory(i), y - OffY, myGraphics, y = AktY)
                     End If
                     y = y + 1
                     MaxEntry = MaxEntry + 1
                 End If
             Next i
             If Not DirOnly Then
-                ShowString("FILE: ", 0, 36, 6, E, True, 5)
+                ShowString("FILE: ", 0, 36, 6, myGraphics, True, 5)
                 ' A width of 17 leaves room for the cursor after a full 16-character name.
-                ShowString(FName, 7, 36, 17, E, True, 5, True)
+                ShowString(FName, 7, 36, 17, myGraphics, True, 5, True)
             End If
-            E.Dispose()
+            myGraphics.Dispose()
         Else
             ' Closed as cancelled, or the repaint after the message would show it again.
             MsgBox("No disk image attached!")
@@ -148,13 +148,13 @@ Public Class frmDisk
     End Sub
 
     Private Sub ShowFName()
-        Dim E As Graphics
+        Dim myGraphics As Graphics
 
         If DiskOpen And Not DirOnly Then
-            E = Graphics.FromHwnd(Me.Handle)
-            ShowString("FILE: ", 0, 36, 6, E, True, 5)
-            ShowString(FName, 7, 36, 17, E, True, 5, True)
-            E.Dispose()
+            myGraphics = Graphics.FromHwnd(Me.Handle)
+            ShowString("FILE: ", 0, 36, 6, myGraphics, True, 5)
+            ShowString(FName, 7, 36, 17, myGraphics, True, 5, True)
+            myGraphics.Dispose()
         End If
     End Sub
 
