@@ -2,8 +2,11 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
     ' The listing takes every typed letter in frmMain_KeyDown: a menu mnemonic needs Alt, as on Windows.
+    ' An Alt+character that no menu claims is a code the listing took, so it does not go on to the menu bar.
     Protected Overrides Function ProcessMnemonic(ByVal charCode As Char) As Boolean
-        Return (Control.ModifierKeys And Keys.Alt) = Keys.Alt AndAlso MyBase.ProcessMnemonic(charCode)
+        If (Control.ModifierKeys And Keys.Alt) <> Keys.Alt Then Return False
+        MyBase.ProcessMnemonic(charCode)
+        Return True
     End Function
 
     Private Sub frmMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown

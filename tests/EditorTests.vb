@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports System.Threading
 
 Public Class EditorTests
@@ -305,6 +306,22 @@ Public Class EditorTests
                            Application.DoEvents()
                            Assert.False(Editor.Main.FileToolStripMenuItem.DropDown.Visible Or Editor.Main.EditToolStripMenuItem.DropDown.Visible, c)
                        Next
+                       ' An Alt+character comes as WM_SYSCHAR, with Alt down in the key state that Mono's X11
+                       ' keyboard keeps for Control.ModifierKeys: the listing's code leaves the menu bar alone, F opens File.
+                       Dim Keyboard As Object = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("Keyboard", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+                       Dim KeyState As Byte() = Keyboard.GetType().GetField("key_state_table", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Keyboard)
+                       KeyState(Keys.Menu) = &H80
+                       Try
+                           For Each c As Char In "2f"
+                               Editor.Main.PreProcessMessage(Message.Create(Editor.Main.Handle, &H106, New IntPtr(AscW(c)), IntPtr.Zero))
+                               Application.DoEvents()
+                               Assert.Equal(c = "f"c, Editor.Main.FileToolStripMenuItem.Selected)
+                           Next
+                       Finally
+                           KeyState(Keys.Menu) = 0
+                       End Try
+                       Assert.True(Editor.Main.FileToolStripMenuItem.DropDown.Visible)
+                       Editor.Main.FileToolStripMenuItem.DropDown.Close()
                    End Sub)
     End Sub
 
