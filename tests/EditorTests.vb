@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Threading
 
 Public Class EditorTests
@@ -308,8 +307,8 @@ Public Class EditorTests
                        Next
                        ' An Alt+character comes as WM_SYSCHAR, with Alt down in the key state that Mono's X11
                        ' keyboard keeps for Control.ModifierKeys: the listing's code leaves the menu bar alone, F opens File.
-                       Dim Keyboard As Object = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("Keyboard", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-                       Dim KeyState As Byte() = Keyboard.GetType().GetField("key_state_table", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Keyboard)
+                       Dim Keyboard As Object = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("Keyboard", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+                       Dim KeyState As Byte() = Editor.Field("key_state_table", Keyboard)
                        KeyState(Keys.Menu) = &H80
                        Try
                            For Each c As Char In "2f"
